@@ -1,5 +1,5 @@
 Imports System.Xml.Serialization
-Imports evvizo.crypto.Crypto
+Imports Org.BouncyCastle.Crypto
 
 Imports System.Web.Services
 Imports System.Xml
@@ -11,14 +11,14 @@ Imports System.Math
 Imports Microsoft.VisualBasic
 
 Imports ICSharpCode.SharpZipLib.Zip
-Imports ICSharpCode.SharpZipLib.Checksums
+Imports ICSharpCode.SharpZipLib.Checksum
 Imports System.Drawing
 Imports System.Drawing.Imaging
 Imports evvizo.QR.Codec
 
 Imports evvizo.QR
-Imports evvizo.crypto.OpenSsl
-Imports evvizo.crypto
+Imports Org.BouncyCastle.OpenSsl
+Imports Org.BouncyCastle
 Imports System
 
 Module globales
@@ -313,7 +313,7 @@ Module globales
         Dim KeyByte() As Byte
 
         KeyByte = File.ReadAllBytes(LlavePrivada)
-        ClaveParametrosBouncy = evvizo.crypto.Security.PrivateKeyFactory.DecryptKey(Password.ToCharArray, KeyByte)
+        ClaveParametrosBouncy = Org.BouncyCastle.Security.PrivateKeyFactory.DecryptKey(Password.ToCharArray, KeyByte)
         StringWriter = New StringWriter()
         pemWriter = New OpenSsl.PemWriter(StringWriter)
         pemWriter.WriteObject(ClaveParametrosBouncy)
@@ -323,9 +323,9 @@ Module globales
         KeyPair = TryCast(pemReader.ReadObject(), AsymmetricCipherKeyPair)
 
         If TipoEncriptacion = 0 Then
-            sign = evvizo.crypto.Security.SignerUtilities.GetSigner("SHA1WithRSAEncryption")
+            sign = Org.BouncyCastle.Security.SignerUtilities.GetSigner("SHA1WithRSAEncryption")
         Else
-            sign = evvizo.crypto.Security.SignerUtilities.GetSigner("MD5WithRSAEncryption")
+            sign = Org.BouncyCastle.Security.SignerUtilities.GetSigner("MD5WithRSAEncryption")
         End If
 
         Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(Cadena)
