@@ -1134,7 +1134,7 @@ Public Class CFD20
 
 
                     NodoComplementoConcepto = documento.CreateElement("ComplementoConcepto")
-                    NodoInstitucionEducativa = documento.CreateElement("iedu", "CuentaPredial", "http://www.sat.gob.mx/iedu")
+                    NodoInstitucionEducativa = documento.CreateElement("iedu", "instEducativas", "http://www.sat.gob.mx/iedu")
 
 
                     atbiedu_version = documento.CreateAttribute("version")
@@ -1685,10 +1685,10 @@ Public Class CFD20
                             Dim donatarias As Complementos20.Donatarias20 = typex.vDonatarias
                             cadenaoriginal = cadenaoriginal & "|" & donatarias.version
                             cadenaoriginal = cadenaoriginal & "|" & donatarias.noAutorizacion
-                            ' The leyenda is written to the XML only. The Donatarias part of the
-                            ' string is version, noAutorizacion and the date-only
-                            ' fechaAutorizacion.
+                            ' The Donatarias part of the string is version, noAutorizacion, the
+                            ' date-only fechaAutorizacion and the leyenda, as in the XML.
                             cadenaoriginal = cadenaoriginal & "|" & Format(donatarias.fechaAutorizacion, "yyyy-MM-dd")
+                            cadenaoriginal = cadenaoriginal & "|" & donatarias.leyenda
                         Case 1 'Divisas
                             Dim divisas As Complementos20.Divisas20 = typex.vDivisas
                             cadenaoriginal = cadenaoriginal & "|" & divisas.version
@@ -1945,7 +1945,7 @@ Public Class CFD20
         Public Sub Nuevo(ByVal rfc As String, ByVal nombre As String, ByVal calle As String, ByVal municipio As String, ByVal estado As String, ByVal pais As String, ByVal codigoPostal As String, Optional ByVal noExterior As String = "", Optional ByVal noInterior As String = "", Optional ByVal colonia As String = "", Optional ByVal localidad As String = "", Optional ByVal referencia As String = "") Implements iEmisor20.Nuevo
             ' Nuevo accepts 12 or more characters, but verificarEmisor later requires exactly 12
             ' or 13.
-            If FiltroCadena(rfc, 0).Length >= 12 Then
+            If FiltroCadena(rfc.ToUpper, 0).Length >= 12 Then
 
                 ' The RFC is uppercased before it is stored. Receptor20 stores its RFC without
                 ' changing case.
@@ -3095,7 +3095,7 @@ Public Class CFD20
 
         ''' <summary>
         ''' The donation complement. version "1.0" and the fixed leyenda text are set in Nuevo. The
-        ''' leyenda is written to the XML but not to the cadena.
+        ''' leyenda is written to the XML and to the cadena.
         ''' </summary>
         Public Class Donatarias20
             Implements iDonatarias20

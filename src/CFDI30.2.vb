@@ -1649,7 +1649,7 @@ Partial Public Class CFDI30
                 'Fecha de autorización del numero de autorización.
                 If CStr(fechaAutorizacion).Length >= 1 And IsDate(fechaAutorizacion) = True Then vfechaAutorizacion = fechaAutorizacion Else Throw New ArgumentException("Error 7201: El campo fechaAutorizacion debe contener ser de tipo fecha")
 
-                ' Fixed text, written only as the leyenda attribute in the XML.
+                ' Fixed text, written as the leyenda attribute in the XML and in the string.
                 vleyenda = "Este comprobante ampara un donativo, el cual será destinado por la donataria a los fines propios de su objeto social. En el caso de que los bienes donados hayan sido deducidos previamente para los efectos del impuesto sobre la renta, este donativo no es deducible. La reproducción no autorizada de este comprobante constituye un delito en los términos de las disposiciones fiscales."
             End Sub
 

@@ -1007,7 +1007,7 @@ Partial Public Class CFDI30
                             nDonatarias.Attributes.Append(atributo)
                             atributo = documento.CreateAttribute("leyenda")
                             ' leyenda is the fixed text set by Donatarias30.Nuevo. It goes
-                            ' into the XML only; CFDiaCadena leaves it out.
+                            ' into the XML and into CFDiaCadena.
                             atributo.Value = donataria.leyenda
                             nDonatarias.Attributes.Append(atributo)
                             nComplemento.AppendChild(nDonatarias)
@@ -1244,9 +1244,10 @@ Partial Public Class CFDI30
                             Dim donataria As Complementos30.Donatarias30 = complemento.vDonatarias
                             cadena = cadena & "|" & donataria.version
                             cadena = cadena & "|" & donataria.noAutorizacion
-                            ' donat contributes version, noAutorizacion and fechaAutorizacion
-                            ' only. The leyenda stays out of the string.
+                            ' donat contributes version, noAutorizacion, fechaAutorizacion
+                            ' and the leyenda.
                             cadena = cadena & "|" & Format(donataria.fechaAutorizacion, "yyyy-MM-dd")
+                            cadena = cadena & "|" & donataria.leyenda
                         Case 1
                             Dim divisa As Complementos30.Divisas30 = complemento.vDivisas
                             cadena = cadena & "|" & divisa.version

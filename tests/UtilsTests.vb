@@ -5,21 +5,6 @@ Public Class UtilsTests
 
     Private ReadOnly u As New Utils
 
-    Friend Shared Function Dato(ByVal nombre As String) As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", nombre)
-    End Function
-
-    Friend Const Password As String = "12345678a"
-
-    Friend Shared Function Temporal(ByVal extension As String) As String
-        Return Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & extension)
-    End Function
-
-    Friend Shared Sub Falla(ByVal codigo As String, ByVal accion As Action)
-        Dim ex = Assert.ThrowsAny(Of Exception)(accion)
-        Assert.Contains("Error " & codigo & ":", ex.Message)
-    End Sub
-
     <Fact>
     Public Sub LeeElCertificado()
         Dim cer = Dato("prueba.cer")
