@@ -95,7 +95,9 @@ Implements iReporteMensualCFD
    Public Function CrearReporteMensual(ByVal RfcEmisor As String, ByVal RutaCarpetaReporte As String) As Boolean Implements iReporteMensualCFD.CrearReporteMensual
       If index.Count > 0 Then
          If IO.Directory.Exists(Trim(RutaCarpetaReporte)) Then
-            Dim sw As New IO.StreamWriter(RutaCarpetaReporte)
+            ' The report is named as the tax authority names it: 1, the issuer's RFC, then the month
+            ' and year of the invoices reported (those of the first one added).
+            Dim sw As New IO.StreamWriter(IO.Path.Combine(Trim(RutaCarpetaReporte), "1" & Trim(RfcEmisor).ToUpper & Format(CType(index(0), resReporteMensual).fecha, "MMyyyy") & ".txt"))
             Dim linea As String
             Dim _resReporteMensual As resReporteMensual
 
