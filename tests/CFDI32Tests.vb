@@ -67,6 +67,14 @@ Public Class CFDI32Tests
         RevisarXML(ruta, "3.2", sello, "LEYENDA")
     End Sub
 
+    ''' <summary>Writes the full invoice, sealed with the test key, and returns the seal.</summary>
+    Friend Function EscribirFactura(ByVal ruta As String) As String
+        Dim cfdi As New CFDI32
+        Dim sello = Sellar(cfdi.CrearCadena(Comprobante, Emisor, Receptor, Conceptos, Complementos, Impuestos))
+        cfdi.CrearXML(sello, Comprobante, Emisor, Receptor, Conceptos, Complementos, Impuestos, ruta)
+        Return sello
+    End Function
+
     <Fact>
     Public Sub ReglasDeLasSobrecargasYErrores()
         RevisarReglas(New CFDI32, Comprobante, Emisor, Receptor, Conceptos, Complementos, Impuestos, Esperada, New Receptor32, New Conceptos32, New Complementos32)
