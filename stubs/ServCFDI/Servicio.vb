@@ -60,9 +60,9 @@ Public Module Servicio
             Dim peticion As New XmlDocument
             peticion.Load(contexto.Request.InputStream)
             Dim operacion = CType(peticion.GetElementsByTagName("Body", Soap)(0).FirstChild, XmlElement)
-            Dim resultado = Ejecutar(operacion.LocalName, operacion)
-            respuesta = "<" & operacion.LocalName & "Response xmlns=""" & Tempuri & """><" & operacion.LocalName & "Result>" &
-                SecurityElement.Escape(resultado) & "</" & operacion.LocalName & "Result></" & operacion.LocalName & "Response>"
+            Dim nombre = operacion.LocalName
+            respuesta = "<" & nombre & "Response xmlns=""" & Tempuri & """><" & nombre & "Result>" &
+                SecurityElement.Escape(Ejecutar(operacion)) & "</" & nombre & "Result></" & nombre & "Response>"
             contexto.Response.StatusCode = 200
         Catch ex As Exception
             respuesta = "<soap:Fault><faultcode>soap:Server</faultcode><faultstring>" & SecurityElement.Escape(ex.Message) & "</faultstring></soap:Fault>"
@@ -75,9 +75,9 @@ Public Module Servicio
     End Sub
 
     ''' <summary>Runs one operation on its parameters and returns the result element's text.</summary>
-    Private Function Ejecutar(ByVal operacion As String, ByVal p As XmlElement) As String
+    Private Function Ejecutar(ByVal p As XmlElement) As String
         Dim valor = Function(nombre As String) p.Item(nombre, Tempuri)?.InnerText
-        Select Case operacion
+        Select Case p.LocalName
             Case "TimbrePrueba"
                 If String.IsNullOrEmpty(valor("Usuario")) Then Throw New Exception("El usuario de panel es requerido")
                 Return Convert.ToBase64String(Timbrar(Convert.FromBase64String(valor("XML")), Nothing))
@@ -91,13 +91,13 @@ Public Module Servicio
                 Return Buscar(valor("CuentaNIP")).Folios.ToString()
             Case "CantidadFoliosPremium"
                 Buscar(valor("CuentaNIP"))
-                Return Timbres.LongCount(Function(t) t.Nip = valor("CuentaNIP") AndAlso t.Fecha.Month = CInt(valor("Mes")) AndAlso t.Fecha.Year = CInt(valor("Año"))).ToString()
+                Return Timbres.Where(Function(t) t.Nip = valor("CuentaNIP") AndAlso t.Fecha.Month = CInt(valor("Mes")) AndAlso t.Fecha.Year = CInt(valor("Año"))).Count().ToString()
             Case "StatusNip"
                 Return Buscar(valor("CuentaNIP")).Estado.ToString()
             Case "CancelacionesViejo"
                 Return Convert.ToBase64String(Cancelar(p, valor))
         End Select
-        Throw New Exception("Operación no soportada: " & operacion)
+        Throw New Exception("Operación no soportada: " & p.LocalName)
     End Function
 
     Private Function Buscar(ByVal nip As String) As Cuenta
