@@ -109,6 +109,8 @@ Implements iReporteMensualCFD
                linea = linea & _resReporteMensual.rfc & "|"
                If _resReporteMensual.serie <> "" Then
                   linea = linea & _resReporteMensual.serie & "|"
+               Else
+                  linea = linea & "|"
                End If
                linea = linea & _resReporteMensual.folio & "|"
                linea = linea & _resReporteMensual.anoAprobacion & _resReporteMensual.noAprobacion & "|"

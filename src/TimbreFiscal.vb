@@ -52,12 +52,16 @@ Public Class TimbreFiscal
                                         'Creación del argumento para llave.pem
                                         crypto.StartInfo.Arguments = "pkcs8 -inform DER -in """ & Trim(LlavePrivada) & """ -passin pass:" & ArgumentoEntreComillas(PasswordLlavePrivada) & " -out """ & rutallave & """"
                                         crypto.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                                        ' A llave.pem left by an earlier call must not pass for
+                                        ' this one.
+                                        File.Delete(rutallave)
                                         'Llamado de la función CRYPTO.EXE
                                         crypto.Start()
                                         ' Waiting for the process to exit ensures llave.pem is
                                         ' fully written before its size is read. The exit code is
                                         ' never read; only the output file decides success.
                                         crypto.WaitForExit()
+                                        crypto.Dispose()
 
                                         Dim llave As New System.IO.FileInfo(rutallave)
                                         ' A converted key larger than 700 bytes counts as success.
@@ -73,11 +77,13 @@ Public Class TimbreFiscal
                                             'Creación del argumento para certificado.pem
                                             crypto1.StartInfo.Arguments = "x509 -inform DER -in """ & Trim(Certificado) & """ -out """ & rutacert & """"
                                             crypto1.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                                            File.Delete(rutacert)
                                             'Llamado de la función CRYPTO.EXE
                                             crypto1.Start()
                                             ' The .pfx step below reads certificado.pem, so this
                                             ' run must finish first.
                                             crypto1.WaitForExit()
+                                            crypto1.Dispose()
 
                                             Dim crypto2 As New Process()
                                             crypto2.StartInfo.FileName = Trim(Environment.GetEnvironmentVariable("WINDIR") & "\crypto.exe")
@@ -87,12 +93,14 @@ Public Class TimbreFiscal
                                             'Creación del argumento para casado.pfx
                                             crypto2.StartInfo.Arguments = "pkcs12 -export -out """ & rutacasado & """ -inkey """ & rutallave & """ -in """ & rutacert & """ -passout pass:" & ArgumentoEntreComillas(PasswordLlavePrivada) & ""
                                             crypto2.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                                            File.Delete(rutacasado)
                                             'Llamado de la función CRYPTO.EXE
                                             crypto2.Start()
                                             crypto2.WaitForExit()
+                                            crypto2.Dispose()
 
-                                            ' The existence of casado.pfx is the only check that
-                                            ' the packing step worked.
+                                            ' The existence of casado.pfx, deleted before this
+                                            ' run, is the only check that the packing step worked.
                                             If My.Computer.FileSystem.FileExists(rutacasado) Then
                                                 If Trim(LCase(AcuseReciboXML)).EndsWith("xml") Then
                                                     Try
@@ -127,6 +135,12 @@ Public Class TimbreFiscal
                                     Catch ex As Exception
                                         'Se devuelve el error controlado 
                                         Throw New ArgumentException(ex.Message)
+                                    Finally
+                                        ' The decrypted key, the certificate and the package are
+                                        ' not left in the temporary folder.
+                                        File.Delete(Environment.GetEnvironmentVariable("TEMP") & "\llave.pem")
+                                        File.Delete(Environment.GetEnvironmentVariable("TEMP") & "\certificado.pem")
+                                        File.Delete(Environment.GetEnvironmentVariable("TEMP") & "\casado.pfx")
                                     End Try
                                 Else
                                     Throw New ArgumentException("Error 9011: El acuse de recibo debe ser una extensión *.xml")
@@ -198,15 +212,13 @@ Public Class TimbreFiscal
                 If LCase(arrRutaDestino(arrRutaDestino.Length - 1)) = "xml" Then
                     ' The source file is read and sent, and the response is written to RutaDestino
                     ' before the source is deleted. If any step fails, the source file stays where
-                    ' it was.
+                    ' it was. When RutaDestino is RutaArchivo, the stamped file replaces it.
                     Try
                         'Se convierten las cadenas en bytes, a través de la funcion ArchivoBytes(), y se pasan como argumento en el metodo FuncionPruebaCFDI
                         globales.CrearArchivo(globales.FuncionPruebaCFDI(globales.ArchivoBytes(RutaArchivo), UsuarioDePanel), RutaDestino)
 
                         'Se valida si exíste el archivo origen (RutaArchivo), en caso de existir se elimina
-                        If System.IO.File.Exists(Trim(RutaArchivo)) Then
-                            ' RutaDestino must differ from RutaArchivo, or this deletes the
-                            ' stamped file that was just written.
+                        If System.IO.File.Exists(Trim(RutaArchivo)) And Not String.Equals(Path.GetFullPath(Trim(RutaArchivo)), Path.GetFullPath(Trim(RutaDestino)), StringComparison.OrdinalIgnoreCase) Then
                             File.Delete(Trim(RutaArchivo))
                         End If
 
@@ -271,7 +283,7 @@ Public Class TimbreFiscal
                                 globales.CrearArchivo(globales.FuncionTimbreCFDI(CuentaNIP, PasswordNIP, globales.ArchivoBytes(RutaArchivo)), RutaDestino)
 
                                 'Se valida si exíste el archivo origen (RutaArchivo), en caso de existir se elimina
-                                If System.IO.File.Exists(Trim(RutaArchivo)) Then
+                                If System.IO.File.Exists(Trim(RutaArchivo)) And Not String.Equals(Path.GetFullPath(Trim(RutaArchivo)), Path.GetFullPath(Trim(RutaDestino)), StringComparison.OrdinalIgnoreCase) Then
                                     File.Delete(Trim(RutaArchivo))
                                 End If
 

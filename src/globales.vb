@@ -118,10 +118,11 @@ Module globales
         qrImage = CType(qrCodeEncoder.Encode(value), Image)
 
         qrImage.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+        qrImage.Dispose()
 
         ms.Close()
 
-        Return ms.GetBuffer()
+        Return ms.ToArray()
     End Function
 
     Public Function FuncionPruebaCFDI(ByVal value As Byte(), Usuario As String) As Byte()
@@ -196,70 +197,82 @@ Module globales
         Dim s As New ZipOutputStream(File.Create(zipFic))
         Dim buffer() As Byte
         Dim entry As ZipEntry
-        Dim Fic As FileStream
+        Dim Fic As FileStream = Nothing
         Dim FicInfo As FileInfo
         Dim FicName As String
-        s.SetLevel(CInt(6))
-        For Each fileName In fileNames
-            Fic = File.OpenRead(fileName)
-            ReDim buffer(Fic.Length - 1)
-            Fic.Read(buffer, 0, buffer.Length)
-            FicName = Path.GetFileName(fileName)
-            entry = New ZipEntry(FicName)
-            FicInfo = New FileInfo(fileName)
-            entry.DateTime = FicInfo.LastWriteTime
-            entry.Size = Fic.Length
-            Fic.Close()
-            crc.Reset()
-            crc.Update(buffer)
-            entry.Crc = crc.Value
-            s.PutNextEntry(entry)
-            s.Write(buffer, 0, buffer.Length)
-        Next
-        s.Finish()
-        s.Close()
+        Try
+            s.SetLevel(CInt(6))
+            For Each fileName In fileNames
+                Fic = File.OpenRead(fileName)
+                ReDim buffer(Fic.Length - 1)
+                Fic.Read(buffer, 0, buffer.Length)
+                FicName = Path.GetFileName(fileName)
+                entry = New ZipEntry(FicName)
+                FicInfo = New FileInfo(fileName)
+                entry.DateTime = FicInfo.LastWriteTime
+                entry.Size = Fic.Length
+                Fic.Close()
+                crc.Reset()
+                crc.Update(buffer)
+                entry.Crc = crc.Value
+                s.PutNextEntry(entry)
+                s.Write(buffer, 0, buffer.Length)
+            Next
+            s.Finish()
+        Finally
+            ' A failed read or write leaves neither the source file nor the zip open.
+            If Not Fic Is Nothing Then Fic.Close()
+            s.Close()
+        End Try
     End Sub
 
     Public Function Descomprimir(ByVal RutaDestino As String, ByVal ArchivoZip As String) As String
         Dim s As New ZipInputStream(New FileStream(ArchivoZip, FileMode.Open, FileAccess.Read))
-        Dim theEntry As ZipEntry = s.GetNextEntry()
+        Dim theEntry As ZipEntry = Nothing
         Dim Archivo As String = ""
-        Dim streamWriter As FileStream
+        Dim streamWriter As FileStream = Nothing
 
-        ' Create the destination dir
-        Directory.CreateDirectory(RutaDestino)
+        Try
+            theEntry = s.GetNextEntry()
 
-        Do While Not theEntry Is Nothing
-            RutaEntradaZip(RutaDestino, theEntry.Name)
-            If theEntry.IsDirectory Then
-                ' Make the directory
-                Directory.CreateDirectory(RutaDestino + "\" + theEntry.Name)
-            Else
-                If Directory.Exists(RutaDestino + "\" + Path.GetDirectoryName(theEntry.Name)) = False Then
-                    Directory.CreateDirectory(RutaDestino + "\" + Path.GetDirectoryName(theEntry.Name))
+            ' Create the destination dir
+            Directory.CreateDirectory(RutaDestino)
+
+            Do While Not theEntry Is Nothing
+                RutaEntradaZip(RutaDestino, theEntry.Name)
+                If theEntry.IsDirectory Then
+                    ' Make the directory
+                    Directory.CreateDirectory(RutaDestino + "\" + theEntry.Name)
+                Else
+                    If Directory.Exists(RutaDestino + "\" + Path.GetDirectoryName(theEntry.Name)) = False Then
+                        Directory.CreateDirectory(RutaDestino + "\" + Path.GetDirectoryName(theEntry.Name))
+                    End If
+                    streamWriter = New FileStream(RutaDestino + "\" + theEntry.Name, FileMode.Create, FileAccess.Write)
+                    If Archivo = "" Then
+                        Archivo = RutaDestino + "\" + theEntry.Name
+                    End If
+
+                    Dim _data As Byte() = New Byte(4096) {}
+                    Dim size As Integer = s.Read(_data, 0, 4096)
+                    Do While (size > 0)
+                        streamWriter.Write(_data, 0, size)
+                        size = s.Read(_data, 0, 4096)
+                    Loop
+                    streamWriter.Close()
                 End If
-                streamWriter = New FileStream(RutaDestino + "\" + theEntry.Name, FileMode.OpenOrCreate, FileAccess.Write)
-                If Archivo = "" Then
-                    Archivo = RutaDestino + "\" + theEntry.Name
-                End If
-
-                Dim _data As Byte() = New Byte(4096) {}
-                Dim size As Integer = s.Read(_data, 0, 4096)
-                Do While (size > 0)
-                    streamWriter.Write(_data, 0, size)
-                    size = s.Read(_data, 0, 4096)
-                Loop
-                streamWriter.Close()
+                Try
+                    theEntry = s.GetNextEntry()
+                Catch ex As Exception
+                    Throw New Exception(ex.Message, ex)
+                End Try
+            Loop
+        Finally
+            ' An entry outside RutaDestino or a read or write error leaves no file open.
+            If Not streamWriter Is Nothing Then streamWriter.Close()
+            If Not s Is Nothing Then
+                s.Close()
             End If
-            Try
-                theEntry = s.GetNextEntry()
-            Catch ex As Exception
-                theEntry = Nothing
-            End Try
-        Loop
-        If Not s Is Nothing Then
-            s.Close()
-        End If
+        End Try
         Return Archivo
     End Function
 

@@ -98,13 +98,12 @@ Public Class Utils
             'Verificar que la llave privada exista en la ruta agregada
             If System.IO.File.Exists(Trim(LlavePrivadaKey)) Then
                 'Valida que exista una password para la llave privada
-                If Not PasswordLlavePrivadaKey.Length < 1 Then
+                If Not Len(PasswordLlavePrivadaKey) < 1 Then
                     ' Any exception from FuncSello, whatever its cause, is reported as a wrong
                     ' password with error 3034.
                     Try
-                        ' Existence was checked on the trimmed path, but the untrimmed path is
-                        ' passed here.
-                        Return globales.FuncSello(Cadena, LlavePrivadaKey, PasswordLlavePrivadaKey, TipoEncriptado)
+                        ' The trimmed path, whose existence was checked above.
+                        Return globales.FuncSello(Cadena, Trim(LlavePrivadaKey), PasswordLlavePrivadaKey, TipoEncriptado)
                     Catch ex As Exception
                         Throw New ArgumentException("Error 3034: La contraseña establecida para la llave privada no es correcta")
                     End Try

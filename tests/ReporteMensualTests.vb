@@ -10,7 +10,7 @@ Public Class ReporteMensualTests
         Directory.CreateDirectory(carpeta)
         Assert.True(reporte.CrearReporteMensual(" aaa010101aaa ", carpeta))
         Assert.Equal({"|BBB010101BBB|A|15|201012345|05/03/2011 10:30:00|1160.5|160|1|I||||",
-                      "|CCC010101CCC1|16|201012345|20/03/2011 18:05:09|116|16|0|E||||"},
+                      "|CCC010101CCC1||16|201012345|20/03/2011 18:05:09|116|16|0|E||||"},
                      File.ReadAllLines(Path.Combine(carpeta, "1AAA010101AAA032011.txt")))
     End Sub
 

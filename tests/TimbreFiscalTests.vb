@@ -70,6 +70,10 @@ Public Class TimbreFiscalTests
         Assert.Equal(20, timbre.noCertificadoSAT.Length)
         Assert.NotEmpty(Convert.FromBase64String(timbre.selloSAT))
         Assert.Equal("||1.0|" & timbre.UUID & "|" & timbre.FechaTimbrado & "|" & sello & "|" & timbre.noCertificadoSAT & "||", timbre.CadenaOriginalSAT)
+        ' The same path for both: the stamped invoice replaces the source.
+        Call New CFDI32Tests().EscribirFactura(origen)
+        Assert.True(timbre.TimbrePrueba(origen, origen, "usuario"))
+        Assert.Equal(timbre.UUID, Nodo(Cargar(origen), "TimbreFiscalDigital").GetAttribute("UUID"))
     End Sub
 
     <Fact>
@@ -104,6 +108,13 @@ Public Class TimbreFiscalTests
         Dim folio = Nodo(Cargar(acuse), "Folios")
         Assert.Equal(uuid, folio("UUID").InnerText)
         Assert.Equal("201", folio("EstatusUUID").InnerText)
+        ' The decrypted key and the package are not left in the temporary folder, so a later
+        ' call with a wrong password or a bad certificate fails.
+        Assert.Empty(Directory.GetFiles(temporal))
+        Falla("9009", Sub() Call New TimbreFiscal().CancelarCFDI(Dato("prueba.cer"), Dato("prueba.key"), "otra", ServicioDePrueba.Nip, ServicioDePrueba.Clave, "AAA010101AAA", uuid, acuse))
+        Dim danado = Apoyo.Temporal(".cer")
+        File.WriteAllText(danado, "no es un certificado")
+        Falla("9011", Sub() Call New TimbreFiscal().CancelarCFDI(danado, Dato("prueba.key"), Password, ServicioDePrueba.Nip, ServicioDePrueba.Clave, "AAA010101AAA", uuid, acuse))
     End Sub
 
     <Fact>

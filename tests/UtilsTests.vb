@@ -43,4 +43,19 @@ Public Class UtilsTests
         Falla("3022", Sub() u.CrearQR("abc", Temporal(".txt")))
     End Sub
 
+    <Fact>
+    Public Sub DescomprimeSobreUnArchivoMayor()
+        ' Comprimir and Descomprimir belong to the library's inner module globales.
+        Dim globales = GetType(Utils).Assembly.GetType("evvizo.xml.com.globales")
+        Dim carpeta = Temporal("")
+        Directory.CreateDirectory(carpeta)
+        Dim archivo = Path.Combine(carpeta, "factura.xml")
+        File.WriteAllText(archivo, "<nuevo/>")
+        Dim zip = Temporal(".zip")
+        globales.GetMethod("Comprimir").Invoke(Nothing, {New String() {archivo}, zip})
+        File.WriteAllText(archivo, "<anterior>mas largo</anterior>")
+        globales.GetMethod("Descomprimir").Invoke(Nothing, {carpeta, zip})
+        Assert.Equal("<nuevo/>", File.ReadAllText(archivo))
+    End Sub
+
 End Class
