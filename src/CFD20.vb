@@ -324,7 +324,7 @@ Public Class CFD20
                                     'Verifica si el total contiene un valor mayor a cero'
                                     If c.total > 0 Then
                                         'Verifica si el tipo de comprobante se ha establecido'
-                                        If c.tipoDeComprobante >= 0 Or c.tipoDeComprobante <= 2 Then
+                                        If c.tipoDeComprobante >= 0 And c.tipoDeComprobante <= 2 Then
                                             Return True
                                         Else
                                             Throw New ArgumentException("Error 2116: El campo tipoDeComprobante del Comprobante debe comprender entre la opcion 'egreso', 'ingreso' y 'traslado'")
@@ -376,7 +376,7 @@ Public Class CFD20
                                 'Verifica si el total contiene un valor mayor a cero'
                                 If c.total > 0 Then
                                     'Verifica si el tipo de comprobante se ha establecido'
-                                    If c.tipoDeComprobante >= 0 Or c.tipoDeComprobante <= 2 Then
+                                    If c.tipoDeComprobante >= 0 And c.tipoDeComprobante <= 2 Then
                                         Return True
                                     Else
                                         Throw New ArgumentException("Error 2116: El campo tipoDeComprobante del Comprobante debe comprender entre la opcion 'egreso', 'ingreso' y 'traslado'")
@@ -2386,7 +2386,7 @@ Public Class CFD20
                     Throw New ArgumentException("Error 2472: El campo CURP debe contener 18 caracteres")
                 End If
 
-                If nivelEducativo >= 0 Or nivelEducativo <= 4 Then
+                If nivelEducativo >= 0 And nivelEducativo <= 4 Then
                     ' The enum name is written with underscores turned into spaces:
                     ' Profesional_técnico becomes "Profesional técnico". Renaming a member changes
                     ' the output text.
@@ -2404,7 +2404,7 @@ Public Class CFD20
                 ' A blank rfcPago leaves vrfcPago as Nothing. CFDiaXML and CFDaCadena both treat
                 ' Nothing as "not given".
                 If Trim(rfcPago) <> "" Then
-                    If FiltroCadena(rfcPago, 0).Length >= 12 Then
+                    If FiltroCadena(rfcPago, 0).Length >= 12 And FiltroCadena(rfcPago, 0).Length <= 13 Then
                         vrfcPago = FiltroCadena(rfcPago, 0)
                     Else
                         Throw New ArgumentException("Error 2474: El campo rfcPAGO en caso de ser establecido debe contener 12 a 13 caracteres")
@@ -2973,7 +2973,7 @@ Public Class CFD20
 
         Public Sub AgregarConcepto(ByVal cantidad As Double, ByVal descripcion As String, ByVal valorUnitario As Double, ByVal importe As Double) Implements iConceptos20.AgregarConcepto
             If cantidad > 0 Then
-                If descripcion.Length >= 1 Then
+                If FiltroCadena(descripcion, 1).Length >= 1 Then
                     Dim res As New resConcepto
                     res.cantidad = FormatNumber(cantidad, 2)
                     res.unidad = ""

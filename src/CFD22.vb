@@ -252,7 +252,7 @@ Public Class CFD22
                 ' Only presence is tested here. The exact length of twenty is enforced in
                 ' Comprobante22.Nuevo.
                 If c.noCertificado.Length >= 1 Then
-                    If c.tipoDeComprobante >= 0 Or c.tipoDeComprobante <= 2 Then
+                    If c.tipoDeComprobante >= 0 And c.tipoDeComprobante <= 2 Then
                         If c.metodoDePago.Length >= 1 Then
                             If c.LugarExpedicion.Length >= 1 Then
                                 Return True
@@ -283,7 +283,7 @@ Public Class CFD22
     Private Function verificarComprobanteCadena(ByVal c As Comprobante22) As Boolean
         If IsDate(c.fecha) Then
             If c.formaDePago.Length >= 1 Then
-                If c.tipoDeComprobante >= 0 Or c.tipoDeComprobante <= 2 Then
+                If c.tipoDeComprobante >= 0 And c.tipoDeComprobante <= 2 Then
                     If c.metodoDePago.Length >= 1 Then
                         If c.LugarExpedicion.Length >= 1 Then
                             Return True
@@ -1394,22 +1394,23 @@ Public Class CFD22
             cad &= "|" & Comprobante.descuento
         End If
 
-        cad &= "|" & Comprobante.total
-        cad &= "|" & Comprobante.metodoDePago
-        cad &= "|" & Comprobante.LugarExpedicion
-
-        ' NumCtaPago comes before TipoCambio and Moneda here. Reordering these lines changes
-        ' the signed string, even though the XML would not change.
-        If Comprobante.NumCtaPago.Length >= 1 Then
-            cad &= "|" & Comprobante.NumCtaPago
-        End If
-
+        ' TipoCambio and Moneda come after descuento and before total, as the standard orders
+        ' them. Reordering these lines changes the signed string, even though the XML would
+        ' not change.
         If Comprobante.TipoCambio.Length >= 1 Then
             cad &= "|" & Comprobante.TipoCambio
         End If
 
         If Comprobante.Moneda.Length >= 1 Then
             cad &= "|" & Comprobante.Moneda
+        End If
+
+        cad &= "|" & Comprobante.total
+        cad &= "|" & Comprobante.metodoDePago
+        cad &= "|" & Comprobante.LugarExpedicion
+
+        If Comprobante.NumCtaPago.Length >= 1 Then
+            cad &= "|" & Comprobante.NumCtaPago
         End If
 
         'CFD 2.2 -------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------
@@ -2981,7 +2982,7 @@ Public Class CFD22
                     Throw New ArgumentException("Error 2472: El campo CURP debe contener 18 caracteres")
                 End If
 
-                If nivelEducativo >= 0 Or nivelEducativo <= 4 Then
+                If nivelEducativo >= 0 And nivelEducativo <= 4 Then
                     ' Example: Bachillerato_o_su_equivalente becomes "Bachillerato o su
                     ' equivalente".
                     vnivelEducativo = nivelEducativo.ToString().Replace("_", " ")
@@ -2998,7 +2999,7 @@ Public Class CFD22
                 ' When rfcPago is blank, vrfcPago stays Nothing, which both writers treat as
                 ' empty.
                 If Trim(rfcPago) <> "" Then
-                    If FiltroCadena(rfcPago, 0).Length >= 12 Then
+                    If FiltroCadena(rfcPago, 0).Length >= 12 And FiltroCadena(rfcPago, 0).Length <= 13 Then
                         vrfcPago = FiltroCadena(rfcPago, 0)
                     Else
                         Throw New ArgumentException("Error 2474: El campo rfcPAGO en caso de ser establecido debe contener 12 a 13 caracteres")

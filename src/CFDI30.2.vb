@@ -1200,7 +1200,7 @@ Partial Public Class CFDI30
         ''' </summary>
         Public Sub AgregarConcepto(ByVal cantidad As Double, ByVal descripcion As String, ByVal valorUnitario As Double, ByVal importe As Double) Implements iConceptos30.AgregarConcepto
             If cantidad > 0 Then
-                If descripcion.Length >= 1 Then
+                If FiltroCadena(descripcion, 1).Length >= 1 Then
                     Dim resultado As New resConcepto
                     resultado.cantidad = FormatNumber(cantidad, 6)
                     resultado.unidad = ""
@@ -1431,7 +1431,7 @@ Partial Public Class CFDI30
                 ' CURP must have exactly 18 characters, otherwise 2472 is thrown.
                 If FiltroCadena(CURP, 1).Length = 18 Then vCURP = FiltroCadena(CURP, 0) Else Throw New ArgumentException("Error 2472: El campo CURP debe contener 18 caracteres")
                 '--------------------------------------------------------------------------------------------------------------
-                If nivelEducativo >= 0 Or nivelEducativo <= 4 Then vnivelEducativo = nivelEducativo.ToString.Replace("_", " ") Else Throw New ArgumentException("Error 2473: El campo nivelEducativo no se ha establecido correctamente")
+                If nivelEducativo >= 0 And nivelEducativo <= 4 Then vnivelEducativo = nivelEducativo.ToString.Replace("_", " ") Else Throw New ArgumentException("Error 2473: El campo nivelEducativo no se ha establecido correctamente")
 
                 'Enumeracion :
 
@@ -1446,8 +1446,8 @@ Partial Public Class CFDI30
                 ' rfcPago is optional. An empty or whitespace-only value leaves it Nothing,
                 ' which both writers treat as absent.
                 If Trim(rfcPago) <> "" Then
-                    ' A given rfcPago needs at least 12 characters after filtering.
-                    If FiltroCadena(rfcPago, 0).Length >= 12 Then vrfcPago = FiltroCadena(rfcPago, 0) Else Throw New ArgumentException("Error 2474: El campo rfcPAGO en caso de ser establecido debe contener 12 a 13 caracteres")
+                    ' A given rfcPago needs 12 or 13 characters after filtering.
+                    If FiltroCadena(rfcPago, 0).Length >= 12 And FiltroCadena(rfcPago, 0).Length <= 13 Then vrfcPago = FiltroCadena(rfcPago, 0) Else Throw New ArgumentException("Error 2474: El campo rfcPAGO en caso de ser establecido debe contener 12 a 13 caracteres")
                 End If
             End Sub
 #End Region

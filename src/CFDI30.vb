@@ -318,7 +318,7 @@ Partial Public Class CFDI30
                 'verificar noCertificado
                 If c.noCertificado.Length >= 1 Then
                     'verificar tipoDeComprobante
-                    If c.tipoDeComprobante >= 0 Or c.tipoDeComprobante <= 2 Then
+                    If c.tipoDeComprobante >= 0 And c.tipoDeComprobante <= 2 Then
                         ' verificarComprobante checks fecha, formaDePago and noCertificado for
                         ' presence, and returns True or throws. The 20-character rule for
                         ' noCertificado is enforced earlier, in Comprobante30.Nuevo.
@@ -347,7 +347,7 @@ Partial Public Class CFDI30
             'verificar formaDePago
             If c.formaDePago.Length >= 1 Then
                 'verificar tipoDeComprobante
-                If c.tipoDeComprobante >= 0 Or c.tipoDeComprobante <= 2 Then
+                If c.tipoDeComprobante >= 0 And c.tipoDeComprobante <= 2 Then
                     Return True
                 Else
                     Throw New ArgumentException("Error 2104: El campo tipoDeComprobante del Comprobante debe comprender entre la opcion 'egreso', 'ingreso' y 'traslado'")

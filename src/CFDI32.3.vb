@@ -1561,7 +1561,7 @@ Partial Public Class CFDI32
                 Else
                     Throw New System.ArgumentException("Error 2472: El campo CURP debe contener 18 caracteres")
                 End If
-                If nivelEducativo >= 0 Or nivelEducativo <= 4 Then
+                If nivelEducativo >= 0 And nivelEducativo <= 4 Then
                     ' The enum name becomes the output text, with each underscore replaced by
                     ' a space. For example, Bachillerato_o_su_equivalente becomes
                     ' "Bachillerato o su equivalente".
@@ -1574,10 +1574,10 @@ Partial Public Class CFDI32
                 Else
                     Throw New System.ArgumentException("Error 2474: El campo autRVOE debe contener como mínimo un caracter")
                 End If
-                ' rfcPago is optional. When given, it must be at least 12 characters after the
+                ' rfcPago is optional. When given, it must be 12 or 13 characters after the
                 ' mode 0 filter.
                 If Trim(rfcPago) <> "" Then
-                    If FiltroCadena(rfcPago, 0).Length >= 12 Then
+                    If FiltroCadena(rfcPago, 0).Length >= 12 And FiltroCadena(rfcPago, 0).Length <= 13 Then
                         vrfcPago = FiltroCadena(rfcPago, 0)
                     Else
                         Throw New System.ArgumentException("Error 2474: El campo rfcPAGO en caso de ser establecido debe contener 12 a 13 caracteres")

@@ -289,7 +289,7 @@ Public Class CFDI32
                 ' Here the certificate number only has to be non-empty. The exact length of 20 is
                 ' enforced earlier, in Comprobante32.Nuevo.
                 If c.noCertificado.Length >= 1 Then
-                    If c.tipoDeComprobante >= 0 Or c.tipoDeComprobante <= 2 Then
+                    If c.tipoDeComprobante >= 0 And c.tipoDeComprobante <= 2 Then
                         ' metodoDePago and LugarExpedicion are also required by
                         ' Comprobante32.Nuevo. They are empty here only when Nuevo was never
                         ' called on this instance.
@@ -324,7 +324,7 @@ Public Class CFDI32
     Private Function verificarComprobanteCadena(ByVal c As CFDI32.Comprobante32) As Boolean
         If IsDate(c.fecha) Then
             If c.formaDePago.Length >= 1 Then
-                If c.tipoDeComprobante >= 0 Or c.tipoDeComprobante <= 2 Then
+                If c.tipoDeComprobante >= 0 And c.tipoDeComprobante <= 2 Then
                     If c.metodoDePago.Length >= 1 Then
                         If c.LugarExpedicion.Length >= 1 Then
                             Return True

@@ -80,6 +80,11 @@ Public Class CFDI32Tests
         RevisarReglas(New CFDI32, Comprobante, Emisor, Receptor, Conceptos, Complementos, Impuestos, Esperada, New Receptor32, New Conceptos32, New Complementos32)
         Dim otro As New Emisor32
         Falla("2201", Sub() otro.Nuevo("AAA0101", New Emisor32.RegimenFiscal32, "X"))
+        ' A Comprobante whose Nuevo stopped at its tipoDeComprobante keeps that type unset.
+        Dim sinTipo As New Comprobante32
+        Falla("2118", Sub() sinTipo.Nuevo(Date.Now, "PAGO", CType(5, Comprobante32.opTipoDeComprobante), "30001000000200000293", "", 1, 1, "EFECTIVO", "MTY"))
+        Falla("2103", Sub() Call New CFDI32().CrearCadena(sinTipo, Emisor, Receptor, Conceptos))
+        Falla("2104", Sub() Call New CFDI32().CrearXML("x", sinTipo, Emisor, Receptor, Conceptos, Temporal(".xml")))
     End Sub
 
 End Class
