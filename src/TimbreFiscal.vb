@@ -35,6 +35,12 @@ Public Class TimbreFiscal
                         If LCase(arrLlavePrivada(arrLlavePrivada.Length - 1)) = "key" Then
                             If System.IO.File.Exists(Trim(LlavePrivada)) Then
                                 If Trim(LCase(AcuseReciboXML)).EndsWith("xml") Then
+                                    'Crea la ruta de la variable de entorno %TEMP% para llave.pem
+                                    Dim rutallave As String = Environment.GetEnvironmentVariable("TEMP") & "\llave.pem"
+                                    'Crea la ruta de la variable de entorno %TEMP% para certificado.pem
+                                    Dim rutacert As String = Environment.GetEnvironmentVariable("TEMP") & "\certificado.pem"
+                                    'Crea la ruta de la variable de entorno %TEMP% para casado.pfx
+                                    Dim rutacasado As String = Environment.GetEnvironmentVariable("TEMP") & "\casado.pfx"
                                     ' This Try also catches the coded errors thrown inside it,
                                     ' such as 9009. They are rethrown with the same message, so
                                     ' callers still see the code.
@@ -47,8 +53,6 @@ Public Class TimbreFiscal
                                         ' the two files written by the first two.
                                         crypto.StartInfo.FileName = Trim(Environment.GetEnvironmentVariable("WINDIR") & "\crypto.exe")
 
-                                        'Crea la ruta de la variable de entorno %TEMP% para llave.pem
-                                        Dim rutallave As String = Environment.GetEnvironmentVariable("TEMP") & "\llave.pem"
                                         'Creación del argumento para llave.pem
                                         crypto.StartInfo.Arguments = "pkcs8 -inform DER -in """ & Trim(LlavePrivada) & """ -passin pass:" & ArgumentoEntreComillas(PasswordLlavePrivada) & " -out """ & rutallave & """"
                                         crypto.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
@@ -72,8 +76,6 @@ Public Class TimbreFiscal
                                             Dim crypto1 As New Process()
                                             crypto1.StartInfo.FileName = Trim(Environment.GetEnvironmentVariable("WINDIR") & "\crypto.exe")
 
-                                            'Crea la ruta de la variable de entorno %TEMP% para certificado.pem
-                                            Dim rutacert As String = Environment.GetEnvironmentVariable("TEMP") & "\certificado.pem"
                                             'Creación del argumento para certificado.pem
                                             crypto1.StartInfo.Arguments = "x509 -inform DER -in """ & Trim(Certificado) & """ -out """ & rutacert & """"
                                             crypto1.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
@@ -88,8 +90,6 @@ Public Class TimbreFiscal
                                             Dim crypto2 As New Process()
                                             crypto2.StartInfo.FileName = Trim(Environment.GetEnvironmentVariable("WINDIR") & "\crypto.exe")
 
-                                            'Crea la ruta de la variable de entorno %TEMP% para casado.pfx
-                                            Dim rutacasado As String = Environment.GetEnvironmentVariable("TEMP") & "\casado.pfx"
                                             'Creación del argumento para casado.pfx
                                             crypto2.StartInfo.Arguments = "pkcs12 -export -out """ & rutacasado & """ -inkey """ & rutallave & """ -in """ & rutacert & """ -passout pass:" & ArgumentoEntreComillas(PasswordLlavePrivada) & ""
                                             crypto2.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
@@ -138,9 +138,9 @@ Public Class TimbreFiscal
                                     Finally
                                         ' The decrypted key, the certificate and the package are
                                         ' not left in the temporary folder.
-                                        File.Delete(Environment.GetEnvironmentVariable("TEMP") & "\llave.pem")
-                                        File.Delete(Environment.GetEnvironmentVariable("TEMP") & "\certificado.pem")
-                                        File.Delete(Environment.GetEnvironmentVariable("TEMP") & "\casado.pfx")
+                                        File.Delete(rutallave)
+                                        File.Delete(rutacert)
+                                        File.Delete(rutacasado)
                                     End Try
                                 Else
                                     Throw New ArgumentException("Error 9011: El acuse de recibo debe ser una extensión *.xml")
