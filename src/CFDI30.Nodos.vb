@@ -1,10 +1,10 @@
 Imports System.Xml
 Imports System.Runtime.InteropServices
 Imports System.Security.Cryptography.X509Certificates
-Imports evvizo.crypto
+Imports Org.BouncyCastle
 Imports ICSharpCode.SharpZipLib.Zip.Compression.Streams
 Imports ICSharpCode.SharpZipLib.Zip.Compression
-Imports ICSharpCode.SharpZipLib.Checksums
+Imports ICSharpCode.SharpZipLib.Checksum
 Imports ICSharpCode.SharpZipLib.Core
 Partial Public Class CFDI30
 

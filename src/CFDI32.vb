@@ -12,7 +12,7 @@ Public Class CFDI32
     ''' <summary>
     ''' Comprueba las dependencias de los nodos y éstos si se les asignaron los atributos requeridos para la generación una factura
     ''' </summary>
-    ''' <param name="SelloDigital">Guarda el certificado de sello digital el cual es generado a través del la clase evvizo.crypto</param>
+    ''' <param name="SelloDigital">Guarda el certificado de sello digital el cual es generado a través del la clase Org.BouncyCastle</param>
     ''' <param name="Comprobante">Establece los atributos del nodo comprobante</param>
     ''' <param name="Emisor">Establece los atributos del nodo emisor</param>
     ''' <param name="Receptor">Establece los atributos del nodo receptor</param>
