@@ -119,10 +119,10 @@ Implements iReporteMensualCFD
                linea = linea & _resReporteMensual.iva & "|"
                linea = linea & _resReporteMensual.estado & "|"
 
-               If _resReporteMensual.comprobante = 0 Then
+               If _resReporteMensual.comprobante = opTipoComprobante.ingreso Then
                   linea = linea & "I||||"
                Else
-                  If _resReporteMensual.comprobante = 1 Then
+                  If _resReporteMensual.comprobante = opTipoComprobante.egreso Then
                      linea = linea & "E||||"
                   Else
                      linea = linea & "T||||"

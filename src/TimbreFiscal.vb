@@ -222,10 +222,8 @@ Public Class TimbreFiscal
                             File.Delete(Trim(RutaArchivo))
                         End If
 
-                        Dim strStructura As globales.ComponentesCFDI
-                        strStructura = New globales.ComponentesCFDI
                         'Sobre estructura se pasa como parametro RutaDestino
-                        strStructura = globales.FuncionLecturaXML(Trim(RutaDestino))
+                        Dim strStructura As globales.ComponentesCFDI = globales.FuncionLecturaXML(Trim(RutaDestino))
 
                         vUUID = strStructura.UUID
                         vFechaTimbrado = strStructura.FechaTimbrado
@@ -287,10 +285,8 @@ Public Class TimbreFiscal
                                     File.Delete(Trim(RutaArchivo))
                                 End If
 
-                                Dim strStructura As globales.ComponentesCFDI
-                                strStructura = New globales.ComponentesCFDI
                                 'Sobre estructura se pasa como parametro RutaDestino
-                                strStructura = globales.FuncionLecturaXML(Trim(RutaDestino))
+                                Dim strStructura As globales.ComponentesCFDI = globales.FuncionLecturaXML(Trim(RutaDestino))
 
                                 vUUID = strStructura.UUID
                                 vFechaTimbrado = strStructura.FechaTimbrado

@@ -78,15 +78,13 @@ Module globales
     End Function
 
     Public Function CertBase64(ByVal certificado As String) As String
-        Dim cert As New X509Certificate
-        cert = X509Certificate.CreateFromCertFile(certificado)
+        Dim cert As X509Certificate = X509Certificate.CreateFromCertFile(certificado)
         Return Convert.ToBase64String(cert.GetRawCertData())
     End Function
 
     Public Function SerieCert(ByVal certificado As String) As String
-        Dim cert As New X509Certificate
+        Dim cert As X509Certificate = X509Certificate.CreateFromCertFile(certificado)
         Dim Serie As String = ""
-        cert = X509Certificate.CreateFromCertFile(certificado)
         For i As Integer = 1 To cert.GetSerialNumberString.Length
             If i / 2 = CLng(i / 2) Then
                 Serie &= Mid(cert.GetSerialNumberString, i, 1)
@@ -96,10 +94,7 @@ Module globales
     End Function
 
     Public Function FechExpCert(ByVal certificado As String) As String
-        Dim cert As New X509Certificate
-        Dim FechaCert As String = ""
-        cert = X509Certificate.CreateFromCertFile(certificado)
-        Dim fecha As String = cert.GetExpirationDateString()
+        Dim cert As X509Certificate = X509Certificate.CreateFromCertFile(certificado)
         Return cert.GetExpirationDateString()
     End Function
 
@@ -108,14 +103,12 @@ Module globales
 
         Dim ms As New MemoryStream
         Dim qrImage As Image
-        Dim qrCodeScale = "4"
-        Dim qrCodeVersion = "8"
         qrCodeEncoder.QRCodeEncodeMode = QRCodeEncoder.ENCODE_MODE.BYTE
-        qrCodeEncoder.QRCodeScale = CType(Convert.ToInt16(qrCodeScale), Integer)
-        qrCodeEncoder.QRCodeVersion = CType(Convert.ToInt16(qrCodeVersion), Integer)
+        qrCodeEncoder.QRCodeScale = 4
+        qrCodeEncoder.QRCodeVersion = 8
         qrCodeEncoder.QRCodeErrorCorrect = QRCodeEncoder.ERROR_CORRECTION.L
 
-        qrImage = CType(qrCodeEncoder.Encode(value), Image)
+        qrImage = qrCodeEncoder.Encode(value)
 
         qrImage.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
         qrImage.Dispose()
@@ -201,7 +194,7 @@ Module globales
         Dim FicInfo As FileInfo
         Dim FicName As String
         Try
-            s.SetLevel(CInt(6))
+            s.SetLevel(6)
             For Each fileName In fileNames
                 Fic = File.OpenRead(fileName)
                 ReDim buffer(Fic.Length - 1)
@@ -335,7 +328,7 @@ Module globales
         pemReader = New OpenSsl.PemReader(New StringReader(StringWriter.ToString()))
         KeyPair = TryCast(pemReader.ReadObject(), AsymmetricCipherKeyPair)
 
-        If TipoEncriptacion = 0 Then
+        If TipoEncriptacion = Utils.opEncriptacion.SHA1 Then
             sign = Org.BouncyCastle.Security.SignerUtilities.GetSigner("SHA1WithRSAEncryption")
         Else
             sign = Org.BouncyCastle.Security.SignerUtilities.GetSigner("MD5WithRSAEncryption")
