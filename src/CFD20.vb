@@ -1275,18 +1275,18 @@ Public Class CFD20
 
             Dim NodoComplemento As XmlElement
             NodoComplemento = documento.CreateElement("Complemento")
-            Dim typex As Complementos20.resComplementos
+            Dim complemento As Complementos20.resComplementos
 
             If Complementos.IsType.Length >= 2 Then
                 For i As Integer = 1 To Complementos.IsType.Length - 1
                     ' IsType(i) selects which field of the resComplementos copy is meaningful.
                     ' AgregarComplemento fills only one of the three and leaves the others
                     ' Nothing.
-                    typex = Complementos.Value(i)
+                    complemento = Complementos.Value(i)
                     Select Case Complementos.IsType(i)
                         Case 0 'Donatarias
 
-                            Dim donatarias As Complementos20.Donatarias20 = typex.vDonatarias
+                            Dim donatarias As Complementos20.Donatarias20 = complemento.vDonatarias
 
                             Dim NodoDonatarias As XmlElement
                             Dim Attributo_donatarias_version As XmlAttribute
@@ -1318,7 +1318,7 @@ Public Class CFD20
                             NodoComplemento.AppendChild(NodoDonatarias)
 
                         Case 1 'Divisas
-                            Dim divisas As Complementos20.Divisas20 = typex.vDivisas
+                            Dim divisas As Complementos20.Divisas20 = complemento.vDivisas
 
                             Dim NodoDivisas As XmlElement
                             Dim Attributo_divisas_version As XmlAttribute
@@ -1337,7 +1337,7 @@ Public Class CFD20
                             NodoComplemento.AppendChild(NodoDivisas)
 
                         Case 2 'ImpuestosLocales
-                            Dim implocales As Complementos20.ImpuestosLocales20 = typex.vImpLocal
+                            Dim implocales As Complementos20.ImpuestosLocales20 = complemento.vImpLocal
 
                             Dim NodoImpuestosLocales As XmlElement
                             Dim Attributo_ImpuestosLocales_version As XmlAttribute
@@ -1672,17 +1672,17 @@ Public Class CFD20
 
         '@ Complementos @'
         If Complementos.ValueAt = True Then
-            Dim typex As Complementos20.resComplementos
+            Dim complemento As Complementos20.resComplementos
             If (Complementos.IsType.Length >= 2) Then
                 ' The loop starts at 1 because vtipo(0) and vcomplemento(0) are placeholders.
                 ' Value() returns the whole vcomplemento array as Object, and Value(i) indexes it
                 ' late-bound. That indexing relies on late binding and would not compile under
                 ' Option Strict On.
                 For i As Integer = 1 To Complementos.IsType.Length - 1
-                    typex = Complementos.Value(i)
+                    complemento = Complementos.Value(i)
                     Select Case Complementos.IsType(i)
                         Case 0 'Donatarias
-                            Dim donatarias As Complementos20.Donatarias20 = typex.vDonatarias
+                            Dim donatarias As Complementos20.Donatarias20 = complemento.vDonatarias
                             cadenaoriginal = cadenaoriginal & "|" & donatarias.version
                             cadenaoriginal = cadenaoriginal & "|" & donatarias.noAutorizacion
                             ' The Donatarias part of the string is version, noAutorizacion, the
@@ -1690,11 +1690,11 @@ Public Class CFD20
                             cadenaoriginal = cadenaoriginal & "|" & Format(donatarias.fechaAutorizacion, "yyyy-MM-dd")
                             cadenaoriginal = cadenaoriginal & "|" & donatarias.leyenda
                         Case 1 'Divisas
-                            Dim divisas As Complementos20.Divisas20 = typex.vDivisas
+                            Dim divisas As Complementos20.Divisas20 = complemento.vDivisas
                             cadenaoriginal = cadenaoriginal & "|" & divisas.version
                             cadenaoriginal = cadenaoriginal & "|" & divisas.tipoOperacion
                         Case 2 'ImpuestosLocales
-                            Dim implocales As Complementos20.ImpuestosLocales20 = typex.vImpLocal
+                            Dim implocales As Complementos20.ImpuestosLocales20 = complemento.vImpLocal
                             ' For local taxes, the two totals come before the entries, unlike the
                             ' federal taxes above, where each total follows its entries.
                             cadenaoriginal = cadenaoriginal & "|" & implocales.version

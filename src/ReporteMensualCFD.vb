@@ -38,20 +38,20 @@ Implements iReporteMensualCFD
                 If Trim(Folio).Length >= 1 Then
                     If IsDate(fecha) Then
                         If estado = opEstado.cancelado Or estado = opEstado.vigente Then
-                            Dim resActivoFijo As New resReporteMensual
+                            Dim resFactura As New resReporteMensual
 
-                            resActivoFijo.rfc = Trim(RfcReceptor.ToUpper)
-                            resActivoFijo.serie = Trim(serie.ToUpper)
-                            resActivoFijo.folio = Trim(Folio)
-                            resActivoFijo.noAprobacion = noAprobacion
-                            resActivoFijo.anoAprobacion = anoAprobacion
-                            resActivoFijo.fecha = fecha
-                            resActivoFijo.total = FormatNumber(total, 2)
-                            resActivoFijo.iva = FormatNumber(IVA, 2)
-                            resActivoFijo.estado = estado
-                            resActivoFijo.comprobante = comprobante
+                            resFactura.rfc = Trim(RfcReceptor.ToUpper)
+                            resFactura.serie = Trim(serie.ToUpper)
+                            resFactura.folio = Trim(Folio)
+                            resFactura.noAprobacion = noAprobacion
+                            resFactura.anoAprobacion = anoAprobacion
+                            resFactura.fecha = fecha
+                            resFactura.total = FormatNumber(total, 2)
+                            resFactura.iva = FormatNumber(IVA, 2)
+                            resFactura.estado = estado
+                            resFactura.comprobante = comprobante
 
-                            index.Add(resActivoFijo)
+                            index.Add(resFactura)
                         Else : Throw New ArgumentException("Error 1705: El estado del comprobante para el Reporte Mensual debe ser entre 0 y 1")
                         End If
                     Else
@@ -64,20 +64,20 @@ Implements iReporteMensualCFD
                 If Trim(Folio).Length >= 1 Then
                    If IsDate(fecha) Then
                       If estado = opEstado.cancelado Or estado = opEstado.vigente Then
-                         Dim resActivoFijo As New resReporteMensual
+                         Dim resFactura As New resReporteMensual
 
-                         resActivoFijo.rfc = Trim(RfcReceptor.ToUpper)
-                         resActivoFijo.serie = ""
-                         resActivoFijo.folio = Trim(Folio)
-                         resActivoFijo.noAprobacion = noAprobacion
-                         resActivoFijo.anoAprobacion = anoAprobacion
-                         resActivoFijo.fecha = fecha
-                         resActivoFijo.total = FormatNumber(total, 2)
-                         resActivoFijo.iva = FormatNumber(IVA, 2)
-                         resActivoFijo.estado = estado
-                         resActivoFijo.comprobante = comprobante
+                         resFactura.rfc = Trim(RfcReceptor.ToUpper)
+                         resFactura.serie = ""
+                         resFactura.folio = Trim(Folio)
+                         resFactura.noAprobacion = noAprobacion
+                         resFactura.anoAprobacion = anoAprobacion
+                         resFactura.fecha = fecha
+                         resFactura.total = FormatNumber(total, 2)
+                         resFactura.iva = FormatNumber(IVA, 2)
+                         resFactura.estado = estado
+                         resFactura.comprobante = comprobante
 
-                         index.Add(resActivoFijo)
+                         index.Add(resFactura)
                       Else : Throw New ArgumentException("Error 1705: El estado del comprobante para el Reporte Mensual debe ser entre 0 y 1")
                       End If
                    Else
