@@ -128,7 +128,7 @@ Partial Public Class CFDI32
         Dim IMPLOCAL_TasadeTraslado As XmlAttribute
         Dim IMPLOCAL_TasadeImporte As XmlAttribute
         Dim resComplemento As Complementos32.resComplementos
-        Dim wln_itif As Integer
+        Dim indiceComplemento As Integer
         ' The declaration names UTF-8. XmlDocument.Save to a stream encodes the output with the
         ' encoding named in the declaration.
         Declaracion = Document.CreateXmlDeclaration("1.0", "UTF-8", Nothing)
@@ -154,10 +154,10 @@ Partial Public Class CFDI32
                 ' Slot 0 of IsType is the placeholder from the array's initial size, so real
                 ' entries start at 1. A Length of at least 2 means at least one complement was
                 ' added. Adding the same complement type twice repeats its pair in schemaLocation.
-                For wln_itif = 1 To Complementos.IsType.Length - 1
+                For indiceComplemento = 1 To Complementos.IsType.Length - 1
                     ' The type codes are set by the AgregarComplemento overloads: 0 for
                     ' Donatarias32, 1 for Divisas32, 2 for ImpuestosLocales32.
-                    Select Case Complementos.IsType(wln_itif)
+                    Select Case Complementos.IsType(indiceComplemento)
                         Case 0
                             schemaLocation &= " http://www.sat.gob.mx/donat http://www.sat.gob.mx/sitio_internet/cfd/donat/donat11.xsd"
                             Attr_DonatXMLns_namespace = Document.CreateAttribute("xmlns:donat")
@@ -533,23 +533,23 @@ Partial Public Class CFDI32
                 Nodo_InformacionAduanera = Nodo_Concepto.InformacionAduanera
                 ' Slot 0 of the pedimento arrays is a placeholder, so real entries start at 1. The
                 ' numero, fecha and aduana arrays always have the same length.
-                For wln_ia As Integer = 1 To Nodo_InformacionAduanera.numero.Length - 1
+                For indicePedimento As Integer = 1 To Nodo_InformacionAduanera.numero.Length - 1
                     ' An entry whose numero is empty is skipped. That happens when
                     ' AgregarPedimento threw after growing the arrays, leaving a slot with no
                     ' numero.
-                    If IsDate(Nodo_InformacionAduanera.fecha(wln_ia)) And Nodo_InformacionAduanera.numero(wln_ia) <> "" Then
+                    If IsDate(Nodo_InformacionAduanera.fecha(indicePedimento)) And Nodo_InformacionAduanera.numero(indicePedimento) <> "" Then
                         et_InformacionAduanera = Document.CreateElement("cfdi", "InformacionAduanera", "http://www.sat.gob.mx/cfd/3")
                         cfdi_numero_InfAduanera = Document.CreateAttribute("numero")
-                        cfdi_numero_InfAduanera.Value = Nodo_InformacionAduanera.numero(wln_ia)
+                        cfdi_numero_InfAduanera.Value = Nodo_InformacionAduanera.numero(indicePedimento)
                         et_InformacionAduanera.Attributes.Append(cfdi_numero_InfAduanera)
                         cfdi_fecha_InfAduanera = Document.CreateAttribute("fecha")
                         ' Only the date part is written here, unlike the Comprobante fecha, which
                         ' includes the time.
-                        cfdi_fecha_InfAduanera.Value = Format(Nodo_InformacionAduanera.fecha(wln_ia), "yyyy-MM-dd")
+                        cfdi_fecha_InfAduanera.Value = Format(Nodo_InformacionAduanera.fecha(indicePedimento), "yyyy-MM-dd")
                         et_InformacionAduanera.Attributes.Append(cfdi_fecha_InfAduanera)
-                        If Nodo_InformacionAduanera.aduana(wln_ia) <> "" Then
+                        If Nodo_InformacionAduanera.aduana(indicePedimento) <> "" Then
                             cfdi_aduana_InfAduanera = Document.CreateAttribute("aduana")
-                            cfdi_aduana_InfAduanera.Value = Nodo_InformacionAduanera.aduana(wln_ia)
+                            cfdi_aduana_InfAduanera.Value = Nodo_InformacionAduanera.aduana(indicePedimento)
                             et_InformacionAduanera.Attributes.Append(cfdi_aduana_InfAduanera)
                         End If
                         et_concepto.AppendChild(et_InformacionAduanera)
@@ -793,10 +793,10 @@ Partial Public Class CFDI32
                                  ByVal Habilitar_Impuestos As Boolean, _
                                  ByVal Impuestos As CFDI32.Impuestos32) As String
         Dim CadenaOriginal As String = ""
-        Dim wln_pd As Integer
-        Dim wln_nr As Integer
-        Dim wln_nt As Integer
-        Dim wln_ic As Integer
+        Dim indiceConcepto As Integer
+        Dim indiceRegimen As Integer
+        Dim indiceImpuesto As Integer
+        Dim indicePedimento As Integer
         Dim resConcepto As CFDI32.Conceptos32.resConcepto
         Dim Nodo_Domicilio As CFDI32.Receptor32.Domicilio32
         Dim Nodo_DomicilioFiscal As CFDI32.Emisor32.DomicilioFiscal32
@@ -808,7 +808,7 @@ Partial Public Class CFDI32
         Dim resComplemento As Complementos32.resComplementos
         Dim Nodo_Donatarias As CFDI32.Complementos32.Donatarias32
         Dim Nodo_Divisas As CFDI32.Complementos32.Divisas32
-        Dim wln_itif As Integer
+        Dim indiceComplemento As Integer
         Dim Nodo_ImpLocal As CFDI32.Complementos32.ImpuestosLocales32
         'Declarar Comprobante------------------------------------------------------------------------------------------------------------------------
         CadenaOriginal &= "||3.2"
@@ -917,8 +917,8 @@ Partial Public Class CFDI32
         End If
         ' The regimes come after both issuer addresses, one segment each, starting from index 1.
         Nodo_Regimen = Emisor.ReadValue
-        For wln_nr = 1 To Nodo_Regimen.Regimen.Length - 1
-            CadenaOriginal &= "|" & Nodo_Regimen.Regimen(wln_nr)
+        For indiceRegimen = 1 To Nodo_Regimen.Regimen.Length - 1
+            CadenaOriginal &= "|" & Nodo_Regimen.Regimen(indiceRegimen)
         Next
         'Receptor------------------------------------------------------------------------------------------------------------------------------------
         CadenaOriginal &= "|" & Receptor.rfc
@@ -958,9 +958,9 @@ Partial Public Class CFDI32
             End If
         End If
         'Conceptos-----------------------------------------------------------------------------------------------------------------------------------
-        For wln_pd = 0 To Conceptos.Count - 1
+        For indiceConcepto = 0 To Conceptos.Count - 1
             ' The concepts are walked in the same order CFDiaXML writes them.
-            resConcepto = Conceptos.Read(wln_pd)
+            resConcepto = Conceptos.Read(indiceConcepto)
             CadenaOriginal &= "|" & resConcepto.cantidad
             CadenaOriginal &= "|" & resConcepto.unidad
             If resConcepto.noIdentificacion.Length >= 1 Then
@@ -973,14 +973,14 @@ Partial Public Class CFDI32
             ' empty numero are skipped here too.
             If resConcepto.ia = True Then
                 Nodo_InformacionAduanera = resConcepto.InformacionAduanera
-                For wln_ic = 1 To Nodo_InformacionAduanera.numero.Length - 1
+                For indicePedimento = 1 To Nodo_InformacionAduanera.numero.Length - 1
                     ' This filter must stay identical to the one in CFDiaXML, or the string would
                     ' cover entries missing from the XML.
-                    If IsDate(Nodo_InformacionAduanera.fecha(wln_ic)) And Nodo_InformacionAduanera.numero(wln_ic) <> "" Then
-                        CadenaOriginal &= "|" & Nodo_InformacionAduanera.numero(wln_ic)
-                        CadenaOriginal &= "|" & Format(Nodo_InformacionAduanera.fecha(wln_ic), "yyyy-MM-dd")
-                        If Nodo_InformacionAduanera.aduana(wln_ic) <> "" Then
-                            CadenaOriginal &= "|" & Nodo_InformacionAduanera.aduana(wln_ic)
+                    If IsDate(Nodo_InformacionAduanera.fecha(indicePedimento)) And Nodo_InformacionAduanera.numero(indicePedimento) <> "" Then
+                        CadenaOriginal &= "|" & Nodo_InformacionAduanera.numero(indicePedimento)
+                        CadenaOriginal &= "|" & Format(Nodo_InformacionAduanera.fecha(indicePedimento), "yyyy-MM-dd")
+                        If Nodo_InformacionAduanera.aduana(indicePedimento) <> "" Then
+                            CadenaOriginal &= "|" & Nodo_InformacionAduanera.aduana(indicePedimento)
                         End If
                     End If
                 Next
@@ -1014,9 +1014,9 @@ Partial Public Class CFDI32
             ' Each retention adds impuesto and importe, and the total follows the list. In the XML
             ' the total is an attribute of Impuestos instead.
             If Impuestos.IsRead Then
-                For wln_nt = 1 To Impuestos.ImpuestoRetenciones.Length - 1
-                    CadenaOriginal &= "|" & Impuestos.ImpuestoRetenciones(wln_nt)
-                    CadenaOriginal &= "|" & Impuestos.ImporteRetenciones(wln_nt)
+                For indiceImpuesto = 1 To Impuestos.ImpuestoRetenciones.Length - 1
+                    CadenaOriginal &= "|" & Impuestos.ImpuestoRetenciones(indiceImpuesto)
+                    CadenaOriginal &= "|" & Impuestos.ImporteRetenciones(indiceImpuesto)
                 Next
                 ' The total is appended only when IsRead is True. Before the first retention it is
                 ' still -1.
@@ -1025,10 +1025,10 @@ Partial Public Class CFDI32
             If Impuestos.IsReadAt Then
                 ' The bound comes from ImpuestoTraslados. It has the same length as the rate and
                 ' amount arrays used below.
-                For wln_nt = 1 To Impuestos.ImpuestoTraslados.Length - 1
-                    CadenaOriginal &= "|" & Impuestos.ImpuestoTraslados(wln_nt)
-                    CadenaOriginal &= "|" & Impuestos.TasaTraslados(wln_nt)
-                    CadenaOriginal &= "|" & Impuestos.ImporteTraslados(wln_nt)
+                For indiceImpuesto = 1 To Impuestos.ImpuestoTraslados.Length - 1
+                    CadenaOriginal &= "|" & Impuestos.ImpuestoTraslados(indiceImpuesto)
+                    CadenaOriginal &= "|" & Impuestos.TasaTraslados(indiceImpuesto)
+                    CadenaOriginal &= "|" & Impuestos.ImporteTraslados(indiceImpuesto)
                 Next
                 CadenaOriginal &= "|" & Impuestos.totalImpuestosTrasladados
             End If
@@ -1038,9 +1038,9 @@ Partial Public Class CFDI32
         If Complementos.ValueAt = True Then
             If Complementos.IsType.Length >= 2 Then
                 ' This walk must match the Complemento loop in CFDiaXML entry for entry.
-                For wln_itif = 1 To Complementos.IsType.Length - 1
-                    resComplemento = Complementos.Value(wln_itif)
-                    Select Case Complementos.IsType(wln_itif)
+                For indiceComplemento = 1 To Complementos.IsType.Length - 1
+                    resComplemento = Complementos.Value(indiceComplemento)
+                    Select Case Complementos.IsType(indiceComplemento)
                         Case 0
                             Nodo_Donatarias = resComplemento.vDonatarias
                             CadenaOriginal &= "|" & Nodo_Donatarias.version
@@ -1057,16 +1057,16 @@ Partial Public Class CFDI32
                             CadenaOriginal &= "|" & Nodo_ImpLocal.TotaldeRetenciones
                             CadenaOriginal &= "|" & Nodo_ImpLocal.TotaldeTraslados
                             'Retenciones
-                            For wln_imp_locales As Integer = 1 To Nodo_ImpLocal.ImportedeRetencion.Length - 1
-                                CadenaOriginal &= "|" & Nodo_ImpLocal.ImpuestodeRetencion(wln_imp_locales)
-                                CadenaOriginal &= "|" & Nodo_ImpLocal.TasadeRetencion(wln_imp_locales)
-                                CadenaOriginal &= "|" & Nodo_ImpLocal.ImportedeRetencion(wln_imp_locales)
+                            For indiceImpuestoLocal As Integer = 1 To Nodo_ImpLocal.ImportedeRetencion.Length - 1
+                                CadenaOriginal &= "|" & Nodo_ImpLocal.ImpuestodeRetencion(indiceImpuestoLocal)
+                                CadenaOriginal &= "|" & Nodo_ImpLocal.TasadeRetencion(indiceImpuestoLocal)
+                                CadenaOriginal &= "|" & Nodo_ImpLocal.ImportedeRetencion(indiceImpuestoLocal)
                             Next
                             'Traslados
-                            For wln_imp_locales As Integer = 1 To Nodo_ImpLocal.ImportedeTraslado.Length - 1
-                                CadenaOriginal &= "|" & Nodo_ImpLocal.ImpuestodeTraslado(wln_imp_locales)
-                                CadenaOriginal &= "|" & Nodo_ImpLocal.TasadeTraslado(wln_imp_locales)
-                                CadenaOriginal &= "|" & Nodo_ImpLocal.ImportedeTraslado(wln_imp_locales)
+                            For indiceImpuestoLocal As Integer = 1 To Nodo_ImpLocal.ImportedeTraslado.Length - 1
+                                CadenaOriginal &= "|" & Nodo_ImpLocal.ImpuestodeTraslado(indiceImpuestoLocal)
+                                CadenaOriginal &= "|" & Nodo_ImpLocal.TasadeTraslado(indiceImpuestoLocal)
+                                CadenaOriginal &= "|" & Nodo_ImpLocal.ImportedeTraslado(indiceImpuestoLocal)
                             Next
                     End Select
                 Next
