@@ -360,7 +360,7 @@ Public Class CFD22
     ''' </summary>
     Private Function CFDaXML(ByVal SelloDigital As String, ByVal Comprobante As Comprobante22, ByVal Emisor As Emisor22, ByVal Receptor As Receptor22, ByVal Conceptos As Conceptos22, ByVal Complementos As Complementos22, ByVal Habilitar_Impuestos As Boolean, ByVal Impuestos As Impuestos22) As Byte()
         Dim xmlDoc As New XmlDocument
-        Dim strAux As String
+        Dim esquemas As String
 
         'INICIO DEL ENCABEZADO DEL XML2
 
@@ -373,24 +373,24 @@ Public Class CFD22
 
         ' Atributos
         Dim atributo As XmlAttribute
-        Dim atributo9 As XmlAttribute
+        Dim atributoVersion As XmlAttribute
 
         ' Namespace declarations are plain attributes on the root. The prefixed complement and
         ' iedu elements created further down depend on their prefixes being declared on the
         ' root here.
-        Dim atributo10 As XmlAttribute = xmlDoc.CreateAttribute("xmlns")
-        Dim atributo11 As XmlAttribute = xmlDoc.CreateAttribute("xmlns:xsi")
+        Dim atributoXmlns As XmlAttribute = xmlDoc.CreateAttribute("xmlns")
+        Dim atributoXmlnsXsi As XmlAttribute = xmlDoc.CreateAttribute("xmlns:xsi")
         ' Created with the xsi prefix and the XMLSchema-instance namespace, so it is written
         ' as xsi:schemaLocation.
-        Dim atributo12 As XmlAttribute = xmlDoc.CreateAttribute("xsi", "schemaLocation", "http://www.w3.org/2001/XMLSchema-instance")
+        Dim atributoSchemaLocation As XmlAttribute = xmlDoc.CreateAttribute("xsi", "schemaLocation", "http://www.w3.org/2001/XMLSchema-instance")
 
         'Namespace de la raiz
-        atributo10.Value = "http://www.sat.gob.mx/cfd/2"
-        atributo11.Value = "http://www.w3.org/2001/XMLSchema-instance"
+        atributoXmlns.Value = "http://www.sat.gob.mx/cfd/2"
+        atributoXmlnsXsi.Value = "http://www.w3.org/2001/XMLSchema-instance"
 
         ' schemaLocation is a space-separated list of namespace and schema pairs. Each
         ' complement in use appends its own pair after this CFD pair.
-        strAux = "http://www.sat.gob.mx/cfd/2 http://www.sat.gob.mx/sitio_internet/cfd/2/cfdv22.xsd"
+        esquemas = "http://www.sat.gob.mx/cfd/2 http://www.sat.gob.mx/sitio_internet/cfd/2/cfdv22.xsd"
 
         ' Index 0 of IsType is an unused slot. A length of 2 or more therefore means at least
         ' one complement was added, and the loop starts at 1.
@@ -402,17 +402,17 @@ Public Class CFD22
                     ' Complemento block below, and a case in CFDaCadena.
                     Select Case Complementos.IsType(i)
                         Case 0
-                            strAux += " http://www.sat.gob.mx/donat http://www.sat.gob.mx/sitio_internet/cfd/donat/donat11.xsd"
+                            esquemas += " http://www.sat.gob.mx/donat http://www.sat.gob.mx/sitio_internet/cfd/donat/donat11.xsd"
                             Dim atributor As XmlAttribute = xmlDoc.CreateAttribute("xmlns:donat")
                             atributor.Value = "http://www.sat.gob.mx/donat"
                             raiz.Attributes.Append(atributor)
                         Case 1
-                            strAux += " http://www.sat.gob.mx/divisas http://www.sat.gob.mx/sitio_internet/cfd/divisas/divisas.xsd"
+                            esquemas += " http://www.sat.gob.mx/divisas http://www.sat.gob.mx/sitio_internet/cfd/divisas/divisas.xsd"
                             Dim atributod As XmlAttribute = xmlDoc.CreateAttribute("xmlns:divisas")
                             atributod.Value = "http://www.sat.gob.mx/divisas"
                             raiz.Attributes.Append(atributod)
                         Case 2
-                            strAux += " http://www.sat.gob.mx/implocal http://www.sat.gob.mx/sitio_internet/cfd/implocal/implocal.xsd"
+                            esquemas += " http://www.sat.gob.mx/implocal http://www.sat.gob.mx/sitio_internet/cfd/implocal/implocal.xsd"
                             Dim atributol As XmlAttribute = xmlDoc.CreateAttribute("xmlns:implocal")
                             atributol.Value = "http://www.sat.gob.mx/implocal"
                             raiz.Attributes.Append(atributol)
@@ -427,7 +427,7 @@ Public Class CFD22
             ' The iedu namespace is declared once if any concept carries the iedu flag. Exit
             ' For keeps a second schema pair from being appended when several concepts do.
             If Conceptos.Read(i).iedu = True Then
-                strAux += " http://www.sat.gob.mx/iedu http://www.sat.gob.mx/sitio_internet/cfd/iedu/iedu.xsd"
+                esquemas += " http://www.sat.gob.mx/iedu http://www.sat.gob.mx/sitio_internet/cfd/iedu/iedu.xsd"
                 Dim atributoi As XmlAttribute = xmlDoc.CreateAttribute("xmlns:iedu")
                 atributoi.Value = "http://www.sat.gob.mx/iedu"
                 raiz.Attributes.Append(atributoi)
@@ -438,17 +438,17 @@ Public Class CFD22
 
         ' Set only after every complement and iedu pair has been appended, so the attribute
         ' holds the complete list.
-        atributo12.Value = strAux
+        atributoSchemaLocation.Value = esquemas
 
         'Agregando el namespace
-        raiz.Attributes.Append(atributo10)
-        raiz.Attributes.Append(atributo12)
-        raiz.Attributes.Append(atributo11)
+        raiz.Attributes.Append(atributoXmlns)
+        raiz.Attributes.Append(atributoSchemaLocation)
+        raiz.Attributes.Append(atributoXmlnsXsi)
 
         'Creando atributo de version 2.2 en el raiz
-        atributo9 = xmlDoc.CreateAttribute("version")
-        atributo9.Value = "2.2"
-        raiz.Attributes.Append(atributo9)
+        atributoVersion = xmlDoc.CreateAttribute("version")
+        atributoVersion.Value = "2.2"
+        raiz.Attributes.Append(atributoVersion)
 
 
         ' serie is optional. An empty value omits this attribute here and its segment in
@@ -832,21 +832,21 @@ Public Class CFD22
         'Creacion nodo raiz Receptor
         Nodo_Receptor_2 = xmlDoc.CreateElement("Receptor")
 
-        Dim atributoReceptor2 As XmlAttribute
+        Dim atributoReceptor As XmlAttribute
         'Creacion atributo rfc de Receptor
-        atributoReceptor2 = xmlDoc.CreateAttribute("rfc")
-        atributoReceptor2.Value = Receptor.rfc
-        Nodo_Receptor_2.Attributes.Append(atributoReceptor2)
+        atributoReceptor = xmlDoc.CreateAttribute("rfc")
+        atributoReceptor.Value = Receptor.rfc
+        Nodo_Receptor_2.Attributes.Append(atributoReceptor)
 
 
         ' The Receptor nombre is optional. Receptor22.Nuevo stores an empty string when none
         ' is given.
         If Receptor.nombre.Length >= 1 Then
-            Dim atributoReceptor3 As XmlAttribute
+            Dim atributoReceptorn As XmlAttribute
             'Creacion atributo nombre de Receptor
-            atributoReceptor3 = xmlDoc.CreateAttribute("nombre")
-            atributoReceptor3.Value = Receptor.nombre
-            Nodo_Receptor_2.Attributes.Append(atributoReceptor3)
+            atributoReceptorn = xmlDoc.CreateAttribute("nombre")
+            atributoReceptorn.Value = Receptor.nombre
+            Nodo_Receptor_2.Attributes.Append(atributoReceptorn)
         End If
 
 
@@ -986,43 +986,43 @@ Public Class CFD22
                     ' compares Nothing as equal to "". CFDaCadena applies the same test, so
                     ' both outputs list the same pedimentos.
                     If IsDate(ia.fecha(e)) = True And ia.numero(e) <> "" Then
-                        Dim Nodo_Advertencia As XmlElement = xmlDoc.CreateElement("InformacionAduanera")
+                        Dim Nodo_InformacionAduanera As XmlElement = xmlDoc.CreateElement("InformacionAduanera")
 
-                        Dim adF As XmlAttribute = xmlDoc.CreateAttribute("numero")
-                        adF.Value = ia.numero(e)
-                        Nodo_Advertencia.Attributes.Append(adF)
+                        Dim adNumero As XmlAttribute = xmlDoc.CreateAttribute("numero")
+                        adNumero.Value = ia.numero(e)
+                        Nodo_InformacionAduanera.Attributes.Append(adNumero)
 
-                        Dim adN As XmlAttribute = xmlDoc.CreateAttribute("fecha")
+                        Dim adFecha As XmlAttribute = xmlDoc.CreateAttribute("fecha")
                         ' Date only, yyyy-MM-dd, unlike the comprobante fecha.
-                        adN.Value = Format(ia.fecha(e), "yyyy-MM-dd")
-                        Nodo_Advertencia.Attributes.Append(adN)
+                        adFecha.Value = Format(ia.fecha(e), "yyyy-MM-dd")
+                        Nodo_InformacionAduanera.Attributes.Append(adFecha)
 
                         ' aduana is optional per pedimento. It is omitted here and in
                         ' CFDaCadena when empty.
                         If ia.aduana(e) <> "" Then
-                            Dim anAD As XmlAttribute = xmlDoc.CreateAttribute("aduana")
-                            anAD.Value = ia.aduana(e)
-                            Nodo_Advertencia.Attributes.Append(anAD)
+                            Dim adAduana As XmlAttribute = xmlDoc.CreateAttribute("aduana")
+                            adAduana.Value = ia.aduana(e)
+                            Nodo_InformacionAduanera.Attributes.Append(adAduana)
                         End If
 
-                        Nodo_Concepto_2.AppendChild(Nodo_Advertencia)
+                        Nodo_Concepto_2.AppendChild(Nodo_InformacionAduanera)
                     End If
                 Next
             End If
 
             'INICIO DE LOS ATRIBUTOS CUENTA PREDIAL
             If Item.cp = True Then
-                Dim ia As Conceptos22.CuentaPredial22 = Item.CuentaPredial
+                Dim cp As Conceptos22.CuentaPredial22 = Item.CuentaPredial
                 ' CuentaPredial22.Nuevo refuses an empty numero. A CuentaPredial22 that never
                 ' went through Nuevo keeps "" and is skipped here.
-                If ia.numero <> "" Then
-                    Dim Nodo_Advertencia As XmlElement = xmlDoc.CreateElement("CuentaPredial")
+                If cp.numero <> "" Then
+                    Dim Nodo_CuentaPredial As XmlElement = xmlDoc.CreateElement("CuentaPredial")
 
-                    Dim adF As XmlAttribute = xmlDoc.CreateAttribute("numero")
-                    adF.Value = ia.numero
-                    Nodo_Advertencia.Attributes.Append(adF)
+                    Dim adNumero As XmlAttribute = xmlDoc.CreateAttribute("numero")
+                    adNumero.Value = cp.numero
+                    Nodo_CuentaPredial.Attributes.Append(adNumero)
 
-                    Nodo_Concepto_2.AppendChild(Nodo_Advertencia)
+                    Nodo_Concepto_2.AppendChild(Nodo_CuentaPredial)
                 End If
             End If
 
@@ -1039,33 +1039,33 @@ Public Class CFD22
                     ' on the root by the iedu loop near the top of this function.
                     Dim nodo_iedu As XmlElement = xmlDoc.CreateElement("iedu", "instEducativas", "http://www.sat.gob.mx/iedu")
 
-                    Dim adF As XmlAttribute = xmlDoc.CreateAttribute("version")
-                    adF.Value = ie.version
-                    nodo_iedu.Attributes.Append(adF)
+                    Dim adVersion As XmlAttribute = xmlDoc.CreateAttribute("version")
+                    adVersion.Value = ie.version
+                    nodo_iedu.Attributes.Append(adVersion)
 
-                    Dim adN As XmlAttribute = xmlDoc.CreateAttribute("nombreAlumno")
-                    adN.Value = ie.nombreAlumno
-                    nodo_iedu.Attributes.Append(adN)
+                    Dim adNombreAlumno As XmlAttribute = xmlDoc.CreateAttribute("nombreAlumno")
+                    adNombreAlumno.Value = ie.nombreAlumno
+                    nodo_iedu.Attributes.Append(adNombreAlumno)
 
-                    Dim adF1 As XmlAttribute = xmlDoc.CreateAttribute("CURP")
-                    adF1.Value = ie.CURP
-                    nodo_iedu.Attributes.Append(adF1)
+                    Dim adCURP As XmlAttribute = xmlDoc.CreateAttribute("CURP")
+                    adCURP.Value = ie.CURP
+                    nodo_iedu.Attributes.Append(adCURP)
 
-                    Dim adN2 As XmlAttribute = xmlDoc.CreateAttribute("nivelEducativo")
-                    adN2.Value = ie.nivelEducativo
-                    nodo_iedu.Attributes.Append(adN2)
+                    Dim adNivelEducativo As XmlAttribute = xmlDoc.CreateAttribute("nivelEducativo")
+                    adNivelEducativo.Value = ie.nivelEducativo
+                    nodo_iedu.Attributes.Append(adNivelEducativo)
 
-                    Dim adF3 As XmlAttribute = xmlDoc.CreateAttribute("autRVOE")
-                    adF3.Value = ie.autRVOE
-                    nodo_iedu.Attributes.Append(adF3)
+                    Dim adAutRVOE As XmlAttribute = xmlDoc.CreateAttribute("autRVOE")
+                    adAutRVOE.Value = ie.autRVOE
+                    nodo_iedu.Attributes.Append(adAutRVOE)
 
                     ' rfcPago is optional. When Nuevo got none, vrfcPago stays Nothing, which
                     ' VB compares as equal to "", so the attribute is omitted.
                     If ie.rfcPago = "" Then
                     Else
-                        Dim adN4 As XmlAttribute = xmlDoc.CreateAttribute("rfcPago")
-                        adN4.Value = ie.rfcPago
-                        nodo_iedu.Attributes.Append(adN4)
+                        Dim adRfcPago As XmlAttribute = xmlDoc.CreateAttribute("rfcPago")
+                        adRfcPago.Value = ie.rfcPago
+                        nodo_iedu.Attributes.Append(adRfcPago)
                     End If
 
                     Nodo_Complemento_Concepto.AppendChild(nodo_iedu)
@@ -1097,15 +1097,15 @@ Public Class CFD22
             ' means at least one tax of that kind exists. This lines up with the IsRead and
             ' IsReadAt tests that CFDaCadena uses.
             If Impuestos.totalImpuestosRetenidos >= 0 Then
-                Dim atributoituImp As XmlAttribute = xmlDoc.CreateAttribute("totalImpuestosRetenidos")
-                atributoituImp.Value = Impuestos.totalImpuestosRetenidos
-                Nodo_Impuestos_2.Attributes.Append(atributoituImp)
+                Dim atributoTotalImpuestos As XmlAttribute = xmlDoc.CreateAttribute("totalImpuestosRetenidos")
+                atributoTotalImpuestos.Value = Impuestos.totalImpuestosRetenidos
+                Nodo_Impuestos_2.Attributes.Append(atributoTotalImpuestos)
             End If
 
             If Impuestos.totalImpuestosTrasladados >= 0 Then
-                Dim atributoituImp As XmlAttribute = xmlDoc.CreateAttribute("totalImpuestosTrasladados")
-                atributoituImp.Value = Impuestos.totalImpuestosTrasladados
-                Nodo_Impuestos_2.Attributes.Append(atributoituImp)
+                Dim atributoTotalImpuestos As XmlAttribute = xmlDoc.CreateAttribute("totalImpuestosTrasladados")
+                atributoTotalImpuestos.Value = Impuestos.totalImpuestosTrasladados
+                Nodo_Impuestos_2.Attributes.Append(atributoTotalImpuestos)
             End If
 
 
@@ -1122,13 +1122,13 @@ Public Class CFD22
                 For i As Integer = 1 To Impuestos.ImpuestoRetenciones.Length - 1
                     Dim Nodo_Retencion As XmlElement = xmlDoc.CreateElement("Retencion")
 
-                    Dim atributoietImp As XmlAttribute = xmlDoc.CreateAttribute("impuesto")
-                    atributoietImp.Value = Impuestos.ImpuestoRetenciones(i)
-                    Nodo_Retencion.Attributes.Append(atributoietImp)
+                    Dim atributoImpuesto As XmlAttribute = xmlDoc.CreateAttribute("impuesto")
+                    atributoImpuesto.Value = Impuestos.ImpuestoRetenciones(i)
+                    Nodo_Retencion.Attributes.Append(atributoImpuesto)
 
-                    Dim atributoieiTA As XmlAttribute = xmlDoc.CreateAttribute("importe")
-                    atributoieiTA.Value = Impuestos.ImporteRetenciones(i)
-                    Nodo_Retencion.Attributes.Append(atributoieiTA)
+                    Dim atributoImporte As XmlAttribute = xmlDoc.CreateAttribute("importe")
+                    atributoImporte.Value = Impuestos.ImporteRetenciones(i)
+                    Nodo_Retencion.Attributes.Append(atributoImporte)
 
                     Nodo_Retenciones.AppendChild(Nodo_Retencion)
                 Next
@@ -1151,17 +1151,17 @@ Public Class CFD22
                 For i As Integer = 1 To Impuestos.ImporteTraslados.Length - 1
                     Dim Nodo_Traslado As XmlElement = xmlDoc.CreateElement("Traslado")
 
-                    Dim atributoTrlImp As XmlAttribute = xmlDoc.CreateAttribute("impuesto")
-                    atributoTrlImp.Value = Impuestos.ImpuestoTraslados(i)
-                    Nodo_Traslado.Attributes.Append(atributoTrlImp)
+                    Dim atributoImpuesto As XmlAttribute = xmlDoc.CreateAttribute("impuesto")
+                    atributoImpuesto.Value = Impuestos.ImpuestoTraslados(i)
+                    Nodo_Traslado.Attributes.Append(atributoImpuesto)
 
-                    Dim atributoTasT As XmlAttribute = xmlDoc.CreateAttribute("tasa")
-                    atributoTasT.Value = Impuestos.TasaTraslados(i)
-                    Nodo_Traslado.Attributes.Append(atributoTasT)
+                    Dim atributoTasa As XmlAttribute = xmlDoc.CreateAttribute("tasa")
+                    atributoTasa.Value = Impuestos.TasaTraslados(i)
+                    Nodo_Traslado.Attributes.Append(atributoTasa)
 
-                    Dim atributoTil As XmlAttribute = xmlDoc.CreateAttribute("importe")
-                    atributoTil.Value = Impuestos.ImporteTraslados(i)
-                    Nodo_Traslado.Attributes.Append(atributoTil)
+                    Dim atributoImporte As XmlAttribute = xmlDoc.CreateAttribute("importe")
+                    atributoImporte.Value = Impuestos.ImporteTraslados(i)
+                    Nodo_Traslado.Attributes.Append(atributoImporte)
 
                     Nodo_Traslados.AppendChild(Nodo_Traslado)
 
@@ -1206,22 +1206,22 @@ Public Class CFD22
                             ' complement loop.
                             Dim CompDonatarias As XmlElement = xmlDoc.CreateElement("donat", "Donatarias", "http://www.sat.gob.mx/donat")
 
-                            Dim adF As XmlAttribute = xmlDoc.CreateAttribute("version")
-                            adF.Value = vDonat.version
-                            CompDonatarias.Attributes.Append(adF)
+                            Dim adVersion As XmlAttribute = xmlDoc.CreateAttribute("version")
+                            adVersion.Value = vDonat.version
+                            CompDonatarias.Attributes.Append(adVersion)
 
-                            Dim adN As XmlAttribute = xmlDoc.CreateAttribute("noAutorizacion")
-                            adN.Value = vDonat.noAutorizacion
-                            CompDonatarias.Attributes.Append(adN)
+                            Dim adNoAutorizacion As XmlAttribute = xmlDoc.CreateAttribute("noAutorizacion")
+                            adNoAutorizacion.Value = vDonat.noAutorizacion
+                            CompDonatarias.Attributes.Append(adNoAutorizacion)
 
-                            Dim adF1 As XmlAttribute = xmlDoc.CreateAttribute("fechaAutorizacion")
+                            Dim adFechaAutorizacion As XmlAttribute = xmlDoc.CreateAttribute("fechaAutorizacion")
                             ' Date only, yyyy-MM-dd, matching the donat segment in CFDaCadena.
-                            adF1.Value = Format(vDonat.fechaAutorizacion, "yyyy-MM-dd")
-                            CompDonatarias.Attributes.Append(adF1)
+                            adFechaAutorizacion.Value = Format(vDonat.fechaAutorizacion, "yyyy-MM-dd")
+                            CompDonatarias.Attributes.Append(adFechaAutorizacion)
 
-                            Dim adN2 As XmlAttribute = xmlDoc.CreateAttribute("leyenda")
-                            adN2.Value = vDonat.leyenda
-                            CompDonatarias.Attributes.Append(adN2)
+                            Dim adLeyenda As XmlAttribute = xmlDoc.CreateAttribute("leyenda")
+                            adLeyenda.Value = vDonat.leyenda
+                            CompDonatarias.Attributes.Append(adLeyenda)
 
                             Nodo_Complementos.AppendChild(CompDonatarias)
 
@@ -1233,13 +1233,13 @@ Public Class CFD22
 
                             Dim CompDivisas As XmlElement = xmlDoc.CreateElement("divisas", "Divisas", "http://www.sat.gob.mx/divisas")
 
-                            Dim adF As XmlAttribute = xmlDoc.CreateAttribute("version")
-                            adF.Value = vDivisas.version
-                            CompDivisas.Attributes.Append(adF)
+                            Dim adVersion As XmlAttribute = xmlDoc.CreateAttribute("version")
+                            adVersion.Value = vDivisas.version
+                            CompDivisas.Attributes.Append(adVersion)
 
-                            Dim adN As XmlAttribute = xmlDoc.CreateAttribute("tipoOperacion")
-                            adN.Value = vDivisas.tipoOperacion
-                            CompDivisas.Attributes.Append(adN)
+                            Dim adTipoOperacion As XmlAttribute = xmlDoc.CreateAttribute("tipoOperacion")
+                            adTipoOperacion.Value = vDivisas.tipoOperacion
+                            CompDivisas.Attributes.Append(adTipoOperacion)
 
                             Nodo_Complementos.AppendChild(CompDivisas)
 
@@ -1256,19 +1256,19 @@ Public Class CFD22
                             ' TotaldeRetenciones and TotaldeTraslados are running sums that
                             ' start at 0, so both are written even when no local tax of that
                             ' kind was added.
-                            Dim adV As XmlAttribute = xmlDoc.CreateAttribute("version")
-                            adV.Value = vImpLoc.version
-                            CompImpLoc.Attributes.Append(adV)
+                            Dim adVersion As XmlAttribute = xmlDoc.CreateAttribute("version")
+                            adVersion.Value = vImpLoc.version
+                            CompImpLoc.Attributes.Append(adVersion)
 
                             'TOTALDE RETENCIONES
-                            Dim adVvT As XmlAttribute = xmlDoc.CreateAttribute("TotaldeRetenciones")
-                            adVvT.Value = vImpLoc.TotaldeRetenciones
-                            CompImpLoc.Attributes.Append(adVvT)
+                            Dim adTotaldeRetenciones As XmlAttribute = xmlDoc.CreateAttribute("TotaldeRetenciones")
+                            adTotaldeRetenciones.Value = vImpLoc.TotaldeRetenciones
+                            CompImpLoc.Attributes.Append(adTotaldeRetenciones)
 
                             'TOTAL DE TRASLADOS
-                            Dim adVT As XmlAttribute = xmlDoc.CreateAttribute("TotaldeTraslados")
-                            adVT.Value = vImpLoc.TotaldeTraslados
-                            CompImpLoc.Attributes.Append(adVT)
+                            Dim adTotaldeTraslados As XmlAttribute = xmlDoc.CreateAttribute("TotaldeTraslados")
+                            adTotaldeTraslados.Value = vImpLoc.TotaldeTraslados
+                            CompImpLoc.Attributes.Append(adTotaldeTraslados)
 
                             'FIN DE SU NODO RIAZ Y ATRIBUTOS
 
@@ -1282,22 +1282,22 @@ Public Class CFD22
                                 Dim nodoRetLoc As XmlElement = xmlDoc.CreateElement("implocal", "RetencionesLocales", "http://www.sat.gob.mx/implocal")
 
                                 'atributo Impuesto Local Retenido
-                                Dim nodoRetLoc1 As XmlAttribute = xmlDoc.CreateAttribute("ImpLocRetenido")
+                                Dim adImpLocRetenido As XmlAttribute = xmlDoc.CreateAttribute("ImpLocRetenido")
                                 ' The three retention arrays grow together in
                                 ' AgregarImpuestoLocalRetenido. a is their shared index and
                                 ' starts at 1, past the empty slot.
-                                nodoRetLoc1.Value = vImpLoc.ImpuestodeRetencion(a)
-                                nodoRetLoc.Attributes.Append(nodoRetLoc1)
+                                adImpLocRetenido.Value = vImpLoc.ImpuestodeRetencion(a)
+                                nodoRetLoc.Attributes.Append(adImpLocRetenido)
 
                                 'atributo Tasa de Retencion
-                                Dim nodoRetLoc2 As XmlAttribute = xmlDoc.CreateAttribute("TasadeRetencion")
-                                nodoRetLoc2.Value = vImpLoc.TasadeRetencion(a)
-                                nodoRetLoc.Attributes.Append(nodoRetLoc2)
+                                Dim adTasadeRetencion As XmlAttribute = xmlDoc.CreateAttribute("TasadeRetencion")
+                                adTasadeRetencion.Value = vImpLoc.TasadeRetencion(a)
+                                nodoRetLoc.Attributes.Append(adTasadeRetencion)
 
                                 'atributo Importe de retencion
-                                Dim nodoRetLoc3 As XmlAttribute = xmlDoc.CreateAttribute("Importe")
-                                nodoRetLoc3.Value = vImpLoc.ImportedeRetencion(a)
-                                nodoRetLoc.Attributes.Append(nodoRetLoc3)
+                                Dim adImporte As XmlAttribute = xmlDoc.CreateAttribute("Importe")
+                                adImporte.Value = vImpLoc.ImportedeRetencion(a)
+                                nodoRetLoc.Attributes.Append(adImporte)
 
                                 ' Añadir el nodo de Retenciones Locales
                                 CompImpLoc.AppendChild(nodoRetLoc)
@@ -1309,22 +1309,22 @@ Public Class CFD22
                                 Dim nodoTrasLoc As XmlElement = xmlDoc.CreateElement("implocal", "TrasladosLocales", "http://www.sat.gob.mx/implocal")
 
                                 'atributo Impuesto Local Trasladado
-                                Dim nodoTrasLoc1 As XmlAttribute = xmlDoc.CreateAttribute("ImpLocTrasladado")
+                                Dim adImpLocTrasladado As XmlAttribute = xmlDoc.CreateAttribute("ImpLocTrasladado")
                                 ' The three transfer arrays grow together in
                                 ' AgregarImpuestoLocalTrasladado. a is their shared index and
                                 ' starts at 1, past the empty slot.
-                                nodoTrasLoc1.Value = vImpLoc.ImpuestodeTraslado(a)
-                                nodoTrasLoc.Attributes.Append(nodoTrasLoc1)
+                                adImpLocTrasladado.Value = vImpLoc.ImpuestodeTraslado(a)
+                                nodoTrasLoc.Attributes.Append(adImpLocTrasladado)
 
                                 'atributo Tasa de Traslado
-                                Dim nodoTrasLoc2 As XmlAttribute = xmlDoc.CreateAttribute("TasadeTraslado")
-                                nodoTrasLoc2.Value = vImpLoc.TasadeTraslado(a)
-                                nodoTrasLoc.Attributes.Append(nodoTrasLoc2)
+                                Dim adTasadeTraslado As XmlAttribute = xmlDoc.CreateAttribute("TasadeTraslado")
+                                adTasadeTraslado.Value = vImpLoc.TasadeTraslado(a)
+                                nodoTrasLoc.Attributes.Append(adTasadeTraslado)
 
                                 'atributo Importe de Traslado
-                                Dim nodoTrasLoc3 As XmlAttribute = xmlDoc.CreateAttribute("Importe")
-                                nodoTrasLoc3.Value = vImpLoc.ImportedeTraslado(a)
-                                nodoTrasLoc.Attributes.Append(nodoTrasLoc3)
+                                Dim adImporte As XmlAttribute = xmlDoc.CreateAttribute("Importe")
+                                adImporte.Value = vImpLoc.ImportedeTraslado(a)
+                                nodoTrasLoc.Attributes.Append(adImporte)
 
                                 ' Añadir el nodo de Trasladados Locales
                                 CompImpLoc.AppendChild(nodoTrasLoc)
@@ -1639,10 +1639,10 @@ Public Class CFD22
             End If
             'INICIO DE LOS ATRIBUTOS CUENTA PREDIAL
             If Item.cp = True Then
-                Dim ia As Conceptos22.CuentaPredial22 = Item.CuentaPredial
+                Dim cp As Conceptos22.CuentaPredial22 = Item.CuentaPredial
                 ' Same empty test as in CFDaXML.
-                If ia.numero <> "" Then
-                    cad &= "|" & ia.numero
+                If cp.numero <> "" Then
+                    cad &= "|" & cp.numero
                 End If
             End If
 
